@@ -6,7 +6,6 @@ Imports System.IO
 Imports System.Globalization
 Imports System.Text
 Imports System.Web.Services
-Imports System.Web
 Partial Class PPortal_NewAppointment
     Inherits System.Web.UI.Page
     ''' <summary>

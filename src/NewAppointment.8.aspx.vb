@@ -1,5 +1,4 @@
 #Region "Namespace"
-Imports System.Web
 Imports System.Web.Services
 Imports System.Configuration
 Imports Cylaza.Mediware.CAS.Core
@@ -327,16 +326,6 @@ Partial Public Class PPortal_NewAppointment
 
     End Function
 
-    ''' <summary>
-    ''' This doubles single quotes so a value can sit inside a quoted DataTable.Select literal. For
-    ''' example, O'Neil becomes O''Neil. Nothing gives an empty string.
-    ''' </summary>
-    Private Shared Function FilterLiteral(ByVal value As String) As String
-        If value Is Nothing Then
-            Return ""
-        End If
-        Return value.Replace("'", "''")
-    End Function
 
     Protected Sub btnloaddrdata_ServerClick(sender As Object, e As EventArgs) Handles btnloaddrdata.ServerClick
         Try

@@ -10,16 +10,6 @@ Imports System.Text
 Partial Public Class PPortal_NewAppointment
     Inherits System.Web.UI.Page
 
-    ''' <summary>
-    ''' Doubles single quotes so a value can sit inside a quoted DataTable.Select literal without
-    ''' ending it early. Nothing becomes an empty string, so the filter still parses.
-    ''' </summary>
-    Private Shared Function FilterLiteral(value As String) As String
-        If value Is Nothing Then
-            Return ""
-        End If
-        Return value.Replace("'", "''")
-    End Function
 
     ''' <summary>
     ''' Builds the day's appointment HTML for one doctor and hospital. Data must contain the Date,

@@ -40,6 +40,7 @@ Partial Public Class PPortal_NewAppointment
                 FillLocation()
                 FillHospital()
                 FillSpeciality()
+                FillSalutation() : FillNationality() : FillOccupation() : FillRegion() : FillMaritialStatus() : FillReligion()
                 ' Session("PortalPatient") must be set, and a non-empty value must be one of the
                 ' listed patients, or SelectedValue throws.
                 If Session("PortalPatient").ToString().Trim().Length > 0 Then
@@ -111,6 +112,7 @@ Partial Public Class PPortal_NewAppointment
                     PaymentGatewayStat = rows(0)("PSC_PAYGATEWAY")
                     PaymentEnabled = rows(0)("PSC_PAYMENT")
                     _GraceDays = rows(0)("PSN_APPGRACEDAY")
+                    Session("GraceDays") = _GraceDays
                     _DistributedDB = rows(0)("PSC_DISTRIBUTED")
                     ViewState("_DistributedDB") = _DistributedDB
                     Session("UserCode") = rows(0)("PSC_DEFPORTALUSCODE")

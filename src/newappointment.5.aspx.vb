@@ -305,26 +305,26 @@ Partial Public Class PPortal_NewAppointment
 
             _mailBody = _mailBody.Replace("[CurDate]", DateTime.Today.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
             _mailBody = _mailBody.Replace("[CurTime]", DateTime.Now.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
-            _mailBody = _mailBody.Replace("[PatientName]", dt(0)("ApBk_PtName"))
-            _mailBody = _mailBody.Replace("[PatientID]", (dt(0)("ApBk_PtNo") & ""))
-            _mailBody = _mailBody.Replace("[AppointmentDate]", dt(0)("ApBk_CAppDate"))
-            _mailBody = _mailBody.Replace("[TokenNo]", dt(0)("ApBk_APPTOKEN"))
+            _mailBody = _mailBody.Replace("[PatientName]", dt.Rows(0)("ApBk_PtName"))
+            _mailBody = _mailBody.Replace("[PatientID]", (dt.Rows(0)("ApBk_PtNo") & ""))
+            _mailBody = _mailBody.Replace("[AppointmentDate]", dt.Rows(0)("ApBk_CAppDate"))
+            _mailBody = _mailBody.Replace("[TokenNo]", dt.Rows(0)("ApBk_APPTOKEN"))
 
-            If Not IsDBNull(dt(0)("ApBk_AppFrom")) Then
-                _mailBody = _mailBody.Replace("[SlotTime]", CDate(dt(0)("ApBk_AppFrom")).ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture))
+            If Not IsDBNull(dt.Rows(0)("ApBk_AppFrom")) Then
+                _mailBody = _mailBody.Replace("[SlotTime]", CDate(dt.Rows(0)("ApBk_AppFrom")).ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture))
             Else
                 _mailBody = _mailBody.Replace("[SlotTime]", "")
             End If
 
 
-            _mailBody = _mailBody.Replace("[DoctorName]", "Dr. " & dt(0)("DOC_NAME"))
-            If Not IsDBNull(dt(0)("ApBk_PTMobile")) Then
-                _mailBody = _mailBody.Replace("[Mobile]", dt(0)("ApBk_PTMobile"))
+            _mailBody = _mailBody.Replace("[DoctorName]", "Dr. " & dt.Rows(0)("DOC_NAME"))
+            If Not IsDBNull(dt.Rows(0)("ApBk_PTMobile")) Then
+                _mailBody = _mailBody.Replace("[Mobile]", dt.Rows(0)("ApBk_PTMobile"))
             Else
                 _mailBody = _mailBody.Replace("[Mobile]", "")
             End If
-            If Not IsDBNull(dt(0)("SPC_DESC")) Then
-                _mailBody = _mailBody.Replace("[Speciality]", dt(0)("SPC_DESC"))
+            If Not IsDBNull(dt.Rows(0)("SPC_DESC")) Then
+                _mailBody = _mailBody.Replace("[Speciality]", dt.Rows(0)("SPC_DESC"))
             Else
                 _mailBody = _mailBody.Replace("[Speciality]", "")
             End If

@@ -361,16 +361,6 @@ Partial Class PPortal_NewAppointment
 
     End Function
 
-    ''' <summary>
-    ''' Doubles single quotes so a value stays inside a quoted DataTable.Select literal; Nothing
-    ''' becomes an empty string.
-    ''' </summary>
-    Private Shared Function FilterLiteral(ByVal value As String) As String
-        If value Is Nothing Then
-            Return String.Empty
-        End If
-        Return value.Replace("'", "''")
-    End Function
 
 
 

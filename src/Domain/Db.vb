@@ -12,28 +12,24 @@ Namespace Cylaza.Mediware.CAS.Domain
     ''' </summary>
     Friend Module Db
         Private ReadOnly _lock As New Object
+        ''' <summary>The configured connection, with |DataDirectory| as the site's App_Data.</summary>
+        Private ReadOnly _settings As New Lazy(Of SqliteConnectionStringBuilder)(
+            Function() New SqliteConnectionStringBuilder(ConfigurationManager.ConnectionStrings("PortalDb").ConnectionString.Replace(
+                "|DataDirectory|", System.Web.Hosting.HostingEnvironment.MapPath("~/App_Data") & "/")))
 
         Friend Function Open() As SqliteConnection
-            Dim cs As String = ConfigurationManager.ConnectionStrings("PortalDb").ConnectionString
-            Dim file As String = Nothing
-            For Each part As String In cs.Split(";"c)
-                Dim kv = part.Split(New Char() {"="c}, 2)
-                If kv.Length = 2 AndAlso kv(0).Trim().Equals("Data Source", StringComparison.OrdinalIgnoreCase) Then file = kv(1).Trim()
-            Next
-            file = file.Replace("|DataDirectory|", System.Web.Hosting.HostingEnvironment.MapPath("~/App_Data") & "/")
+            Dim settings = _settings.Value
+            Dim conn As New SqliteConnection(settings.ConnectionString)
             SyncLock _lock
-                If Not System.IO.File.Exists(file) Then
-                    Using con As New SqliteConnection("Data Source=" & file & ";Version=3")
-                        con.Open()
-                        Using cmd = con.CreateCommand()
-                            cmd.CommandText = System.IO.File.ReadAllText(Path.Combine(Path.GetDirectoryName(file), "schema.sql"))
-                            cmd.ExecuteNonQuery()
-                        End Using
+                Dim isNew As Boolean = Not File.Exists(settings.DataSource)
+                conn.Open()
+                If isNew Then
+                    Using cmd = conn.CreateCommand()
+                        cmd.CommandText = File.ReadAllText(Path.Combine(Path.GetDirectoryName(settings.DataSource), "schema.sql"))
+                        cmd.ExecuteNonQuery()
                     End Using
                 End If
             End SyncLock
-            Dim conn As New SqliteConnection("Data Source=" & file & ";Version=3")
-            conn.Open()
             Return conn
         End Function
 
@@ -76,11 +72,6 @@ Namespace Cylaza.Mediware.CAS.Domain
             Using rd = cmd.ExecuteReader()
                 dt.Load(rd)
             End Using
-            For Each col As DataColumn In dt.Columns
-                col.ReadOnly = False
-                col.AllowDBNull = True
-                col.MaxLength = -1
-            Next
             Return dt
         End Function
 

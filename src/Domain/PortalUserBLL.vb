@@ -147,16 +147,17 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' booking has ApBk_SLNO set, 0 when it was not saved.
         ''' </summary>
         Public Function GenerateNewAppointment(ByVal dto As AppointmentDto, ByVal bWaitList As Boolean, ByVal bOverBook As Boolean, ByVal trans As DbTransaction, ByVal remarks As String, ByVal fromPortal As String) As AppointmentDto
-            Using con = Db.Open(), tr = con.BeginTransaction()
-                If Save(tr, dto, Not bOverBook) Then tr.Commit()
-            End Using
-            Return dto
+            Return SaveAlone(dto, Not bOverBook)
         End Function
 
         ''' <summary>Saves a booking that waits for its payment, as its cancel flag says.</summary>
         Public Function GenerateCancelledAppointment(ByVal dto As AppointmentDto) As AppointmentDto
+            Return SaveAlone(dto, False)
+        End Function
+
+        Private Function SaveAlone(ByVal dto As AppointmentDto, ByVal checkSlot As Boolean) As AppointmentDto
             Using con = Db.Open(), tr = con.BeginTransaction()
-                If Save(tr, dto, False) Then tr.Commit()
+                If Save(tr, dto, checkSlot) Then tr.Commit()
             End Using
             Return dto
         End Function

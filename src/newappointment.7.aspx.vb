@@ -194,6 +194,7 @@ Partial Class PPortal_NewAppointment
                                     aStrBlock = "[AB_DoctorCode]='" & FilterLiteral(Data("Doctor")) & "' and "
                                     aStrBlock += Val(SlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " >= [AB_AppNFrom] and "
                                     aStrBlock += Val(SlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture)) & " <= [AB_AppNTo] "
+                                    aStrBlock = aStrBlock & " AND [AB_Date] = '" & SchDate.AddDays(j) & "'  "
                                     Dim drAB() As DataRow = dtBlock.Select(aStrBlock)
                                     If drAB.Count > 0 Then
                                         DateDif = DateAndTime.DateDiff(DateInterval.Minute, drAB(0)("AB_AppFrom"), drAB(0)("AB_AppTo"))

@@ -59,7 +59,7 @@ Public Class SlotTests
         Site.Exec("UPDATE DoctorHospital SET DON_WEBTIMEAPPCOUNT = 1 WHERE DO_CODE = 'D001' AND MH_Code = 'MH01'")
         Book(2, "10:00", "", 6, "MH01000002", "PORTAL")
         Dim html = Fill("FillSlots", Site.Day(2))
-        StringAssert.Contains("You have reached the number of web appointments allowed", html)
+        StringAssert.Contains("No more web appointments can be booked with this doctor on this day", html)
         Assert.IsEmpty(Times(html))
     End Sub
 
@@ -78,6 +78,16 @@ Public Class SlotTests
         html = Fill("FillWeekSlots", Site.Day(1), page:=5)
         Assert.AreEqual(0, Regex.Matches(html, "class='ScheduleTitle'").Count)
         StringAssert.Contains("No Schedule Found", html)
+    End Sub
+
+    <Test>
+    Public Sub J7_WeekViewBlocksOnlyTheBlockedDay()
+        ' The seed blocks 09:30-10:00 on day 4 alone; day 5 is a holiday.
+        Dim html = Fill("FillWeekSlots", Site.Day(1))
+        For Each d In {1, 2, 3, 6, 7}
+            StringAssert.Contains("data-date='" & Site.Day(d) & "' data-doc='D001' data-slot='09:45'", html)
+        Next
+        StringAssert.DoesNotContain("data-date='" & Site.Day(4) & "' data-doc='D001' data-slot='09:45'", html)
     End Sub
 
     <Test>

@@ -61,7 +61,7 @@ INSERT INTO MultiHospital VALUES ('MH01', 'Riverside General Hospital', 'KOCHI',
 INSERT INTO HospitalSettings VALUES (0, '24', '', '');
 INSERT INTO Users VALUES ('PORTAL', 'Patient Portal', 'A');
 INSERT INTO PortalSettings VALUES ('MH01', 'N', 'N', 1, 'N', 'PORTAL', 'D', 100), ('MH02', 'N', 'N', 1, 'N', 'PORTAL', 'D', 100);
-INSERT INTO PortalMessage VALUES ('PATIENT PORTAL DOCTOR MESSAGE', 'You have reached the number of web appointments allowed with this doctor for the day.');
+INSERT INTO PortalMessage VALUES ('PATIENT PORTAL DOCTOR MESSAGE', 'No more web appointments can be booked with this doctor on this day.');
 INSERT INTO ImagePath VALUES ('PatientApp', '..');
 INSERT INTO Salutation VALUES ('MR', 'Mr.', 'Y'), ('MRS', 'Mrs.', 'Y'), ('MS', 'Ms.', 'Y'), ('MST', 'Master', 'Y'), ('BABY', 'Baby of', 'N');
 INSERT INTO Nationality VALUES ('IN', 'Indian'), ('LK', 'Sri Lankan'), ('OT', 'Other');

@@ -17,8 +17,7 @@ Partial Class PPortal_NewAppointment
         Return value.Replace("'", "''")
     End Function
     ''' <summary>
-    ''' Returns the HTML for one doctor's slots on one day, or the exception message if anything
-    ''' fails.
+    ''' Returns the HTML for one doctor's slots on one day; a failure is logged and thrown on.
     ''' </summary>
     Private Shared Function AppDayView(ByVal Data As System.Collections.Generic.Dictionary(Of String, String), ByVal TimeFormatCAS As String) As String
         Dim dtLoopDay, sdate As Date
@@ -154,12 +153,12 @@ Partial Class PPortal_NewAppointment
                                 conflictblock = True
                                 commcancel = drm(0)("DOC_REMARKS").ToString
 
-                                ' Leave covers its whole interval plus one slot, measured from the
-                                ' current slot. For example, 09:00-10:00 with 15-minute slots
-                                ' gives 60/15+1 = 5 slots, so the loop jumps 75 minutes. Assigning
-                                ' to the Integer rounds a fractional result, so 50/15 gives 3+1 =
-                                ' 4.
-                                slotcount = DateDiff(DateInterval.Minute, drm(0)("CSN_STIME"), drm(0)("CSN_ETIME"))
+                                ' Leave covers the rest of its interval plus one slot, measured
+                                ' from the current slot. For example, 09:00-10:00 with 15-minute
+                                ' slots gives 60/15+1 = 5 slots at 09:00, so the loop jumps 75
+                                ' minutes. Assigning to the Integer rounds a fractional result,
+                                ' so 50/15 gives 3+1 = 4.
+                                slotcount = DateDiff(DateInterval.Minute, dtLoopDay, dtLoopDay.Date.Add(CDate(drm(0)("CSN_ETIME")).TimeOfDay))
                                 Session = (slotcount / schRow("SlotDuation")) + 1
 
                             End If
@@ -183,7 +182,7 @@ Partial Class PPortal_NewAppointment
                             expblk += Val(dtLoopDay.ToString("HHmm", Globalization.CultureInfo.InvariantCulture)) & " <= [AB_AppNTo] "
                             Dim drBlock As DataRow() = dtblockslot.Select(expblk)
                             If drBlock.Count > 0 Then
-                                slotcount = DateDiff(DateInterval.Minute, drBlock(0)("AB_AppFrom"), drBlock(0)("AB_AppTo"))
+                                slotcount = DateDiff(DateInterval.Minute, dtLoopDay, dtLoopDay.Date.Add(CDate(drBlock(0)("AB_AppTo")).TimeOfDay))
                                 Session = (slotcount / schRow("SlotDuation")) + 1
                                 If Session > 1 Then
                                     ' Token is advanced by the extra slots skipped, so later
@@ -329,10 +328,9 @@ Partial Class PPortal_NewAppointment
 
 myblock:
         Catch ex As Exception
-            ' The error is logged with the request URL, and its message is returned to the page in
-            ' place of the slot HTML.
+            ' The error is logged with the request URL and thrown on, so the page method fails.
             gen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
-            Return ex.Message
+            Throw
         End Try
         Return str.ToString()
     End Function

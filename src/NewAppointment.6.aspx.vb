@@ -37,9 +37,8 @@ Partial Class PPortal_NewAppointment
             ' leaves Session("Balance") as it was.
             If TypeOf ret Is Boolean Then
                 If CType(ret, Boolean) = True Then
-                    ' Session("Balance") receives Bal, the negated charge, and not a value read
-                    ' back from the store.
-                    System.Web.HttpContext.Current.Session("Balance") = Bal
+                    ' Session("Balance") receives the balance left after the charge.
+                    System.Web.HttpContext.Current.Session("Balance") = Val(Balance) + Bal
                 End If
             End If
 
@@ -249,7 +248,7 @@ Partial Class PPortal_NewAppointment
                 Dim appinfo As New Dictionary(Of String, String)
                 appinfo.Add("Speciality", Speciality)
                 appinfo.Add("PatientName", PNODto.PtName)
-                appinfo.Add("DoctorName", "Dr." & rowsDoc1(0)("DocName"))
+                appinfo.Add("DoctorName", "Dr." & If(rowsDoc1.Count > 0, rowsDoc1(0)("DocName"), ""))
                 ' The date is written as dd/MMM/yyyy, followed by a comma and the weekday name.
                 appinfo.Add("appdate", objfunc.GetDateString(PNODto.ApBk_AppDate, "dd/MMM/yyyy") & "," & PNODto.ApBk_AppDate.ToString("dddd"))
                 If Data("AppointmentType") = "S" Then 'S--For Direct Schedule

@@ -195,16 +195,17 @@ Partial Public Class PPortal_NewAppointment
                                         Else
 
                                             sb.AppendLine("<div class='NoSlots'> No Slots Available </div>")
-
+                                            appCnt = 0
                                         End If
 
                                         Dim tokenC As Integer = 0
                                         ' The counter starts one step below SSN_INETSTART, so the
                                         ' first increment lands on it. For example, start 11, step
                                         ' 2 and SSN_INETTOKEN 4 give tokens 11, 13, 15 and 17. A
-                                        ' step of 0 repeats the start token every time.
+                                        ' step of 0 repeats the start token every time. No more than
+                                        ' appCnt free tokens are listed.
                                         tokenNum = SSN_INETSTART - TokenAdvStep
-                                        While (tokenC < TokenAdvTimer)
+                                        While (tokenC < TokenAdvTimer) AndAlso appCnt > 0
                                             tokenNum += TokenAdvStep
                                             tokenC = tokenC + 1
 
@@ -257,7 +258,7 @@ Partial Public Class PPortal_NewAppointment
                                                 strSTime = strSTime & " data-session='" & row.Item("CS_CODE") & "'"
                                                 strSTime = strSTime & " data-token='" & tokenNum & "'"
                                                 strSTime = strSTime & " data-teleconsult='" & Tele & "'"
-                                                strSTime = strSTime & " id='" & "divSlot" & curDate.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & row.Item("cs_code") & "'"
+                                                strSTime = strSTime & " id='" & "divSlot" & curDate.AddDays(i).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & row.Item("cs_code") & tokenNum & "'"
                                                 ' The value "24" selects a 24-hour time. Any other
                                                 ' value gives a 12-hour time with AM/PM, always in
                                                 ' the invariant culture.
@@ -277,6 +278,7 @@ Partial Public Class PPortal_NewAppointment
                                                 sb.AppendLine("<div class='Session' style='margin-top: 4px;' >" & row.Item("CSC_DESC") & "</div>")
                                                 sb.AppendLine("</div>")
                                                 sb.AppendLine("</tr>")
+                                                appCnt -= 1
                                             End If
 
                                         End While
@@ -315,9 +317,9 @@ Partial Public Class PPortal_NewAppointment
             sb.AppendLine("<input type='hidden' id='txtCurDate' value='" & curDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & "'/>")
             renderString = sb.ToString()
         Catch ex As Exception
-            ' Any failure is logged, and its message is returned in place of the HTML fragment.
+            ' Any failure is logged and thrown on, so the page method fails.
             genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
-            renderString = ex.Message
+            Throw
         End Try
 
         Return renderString

@@ -166,7 +166,7 @@ Partial Public Class PPortal_NewAppointment
                                     End If
                                 End If
                                 If IsDBNull(lobj("CSC_DESC")) = False Then
-                                    strHTML.AppendLine("<tr><td colspan='3' class='SchBalance ScheduleTitle'><div class='ScheduleTitle' style='float:left;'>" & lobj("CSC_DESC") & "</div><td></tr>")
+                                    strHTML.AppendLine("<tr><td colspan='3' class='SchBalance ScheduleTitle'><div class='ScheduleTitle' style='float:left;'>" & lobj("CSC_DESC") & "</div></td></tr>")
                                 End If
                                 If doctorLeave Then
                                     strHTML.AppendLine(" <tr><td colspan='3' class='NoSlots'>")
@@ -222,7 +222,9 @@ Partial Public Class PPortal_NewAppointment
 
                                     ' Once this user holds as many tokens in the session as
                                     ' SSN_INETTOKEN allows, the session shows "No Slots Available"
-                                    ' in place of a token list.
+                                    ' in place of a token list. Otherwise col1 free tokens at most
+                                    ' are listed: what the user may still take, and no more than
+                                    ' the session has left.
                                     If PerTokenTime1 > UserinToken Then
                                         Dim max1 = TotalTokens - Token
                                         Dim max2 = PerTokenTime1 - UserinToken
@@ -238,12 +240,12 @@ Partial Public Class PPortal_NewAppointment
                                     j = 0
                                     ' Starts one step below SSN_INETSTART because the loop adds
                                     ' the step before its first use. With start 10 and step 2,
-                                    ' tokens 10, 12, 14 and so on are offered, SSN_INETTOKEN of
+                                    ' tokens 10, 12, 14 and so on are offered, at most SSN_INETTOKEN of
                                     ' them in all.
                                     Count = starttime1 - Adva1
-                                    ' The loop count comes from SSN_INETTOKEN alone. The step only
-                                    ' sets which token numbers are visited.
-                                    Do While j < PerTokenTime1
+                                    ' SSN_INETTOKEN token numbers are visited, the step setting
+                                    ' which ones, until col1 free tokens are listed.
+                                    Do While j < PerTokenTime1 AndAlso col1 > 0
                                         Count = Count + Adva1
                                         j = j + 1
                                         Dim strtappfilter = ""
@@ -315,7 +317,7 @@ Partial Public Class PPortal_NewAppointment
                                         slot_date = slot_date + " data-session='" & lobj("CS_CODE") & "'"
                                         slot_date = slot_date + " data-token='" & Count & "'"
                                         slot_doc_Session = ""
-                                        slot_date = slot_date + " id='divSlot" & curdatedt.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & lobj("cs_code") & "'"
+                                        slot_date = slot_date + " id='divSlot" & curdatedt.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & lobj("cs_code") & Count & "'"
                                         ' Only the exact value "24" selects 24-hour times.
                                         ' Anything else gives 12-hour times with AM/PM. The
                                         ' invariant culture keeps the AM/PM text fixed.
@@ -342,6 +344,7 @@ Partial Public Class PPortal_NewAppointment
 
                                         strHTML.AppendLine("<div id='ios-arrow-left' ><a href='#' class='BookNow' data-teleconsult='" + ConType + "' >Book Now</a></div></td>")
                                         strHTML.AppendLine("</tr>")
+                                        col1 = col1 - 1
                                     Loop
                                 End If
                             Next
@@ -361,7 +364,7 @@ Partial Public Class PPortal_NewAppointment
             Return strHTML.ToString
         Catch ex As Exception
             GenFunc.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod.Name + " , Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex)
-            Return ex.ToString
+            Throw
         End Try
     End Function
 

@@ -159,16 +159,16 @@ Partial Public Class PPortal_NewAppointment
                                         sADate = sADate & " data-token='" & iMinusToken & "'"
                                         If IsDBNull(ApptRows(0)("ApBk_AppRemarks")) = False Then
                                             If (Len(Trim(ApptRows(0)("ApBk_AppRemarks"))) > 0) Then
-                                                sADate = sADate & " data-Remarks='" & ApptRows(0)("ApBk_AppRemarks") & "'"
+                                                sADate = sADate & " data-Remarks='" & HttpUtility.HtmlEncode(ApptRows(0)("ApBk_AppRemarks")) & "'"
                                             Else
                                                 sADate = sADate & " data-Remarks=''"
                                             End If
                                         End If
 
-                                        sADate = sADate & " title='Booked' "
+                                        sADate = sADate & " title='Booked"
                                         If IsDBNull(ApptRows(0)("ApBk_AppRemarks")) = False Then
                                             If (Len(Trim(ApptRows(0)("ApBk_AppRemarks"))) > 0) Then
-                                                sADate = sADate & " [ " & ApptRows(0)("ApBk_AppRemarks") & " ]"
+                                                sADate = sADate & " [ " & HttpUtility.HtmlEncode(ApptRows(0)("ApBk_AppRemarks")) & " ]"
                                             End If
                                         End If
                                         sADate = sADate & "' "
@@ -216,7 +216,7 @@ Partial Public Class PPortal_NewAppointment
             sReturn = sbAppToken.ToString
         Catch ex As Exception
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
-            sReturn = ex.ToString
+            Throw
         End Try
         Return sReturn
     End Function

@@ -162,7 +162,7 @@ Partial Class PPortal_NewAppointment
                     _speList = _speList & "'" & row("SpCode").ToString() & "', "
                 Next
             End If
-            Dim trimChars = New Char() {","c}
+            Dim trimChars = New Char() {","c, " "c}
             _speList = _speList.TrimEnd(trimChars)
             FillSpeciality(_speList)
 
@@ -184,7 +184,7 @@ Partial Class PPortal_NewAppointment
                             For Each row As DataRow In _tempoary.Rows
                                 _DSSpeList = _DSSpeList & "'" & row("SpCode").ToString() & "', "
                             Next
-                            Dim _trimChars = New Char() {","c}
+                            Dim _trimChars = New Char() {","c, " "c}
                             _DSSpeList = _DSSpeList.TrimEnd(_trimChars)
                             FillSpeciality(_DSSpeList)
                         End If

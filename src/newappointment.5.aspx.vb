@@ -33,6 +33,8 @@ Partial Public Class PPortal_NewAppointment
 
 
             If Data("PatNo").ToString.Trim.Length = 10 Then
+                ' Only a patient linked to this user, and offered on the page, is booked.
+                If New PortalUserBLL().GetLinkedPatients(System.Web.HttpContext.Current.Session("PortalUserCode")).Select("PPN_ACTIVE=1 AND PT_NO='" & FilterLiteral(Data("PatNo").ToString.Trim) & "'").Length = 0 Then Return "Error"
                 oDt = New PatientBLL().GetPatientById(Data("PatNo").ToString(), "", "", "", "")
                 If oDt.Rows.Count > 0 Then
                     oAppointmentDTO.ApBk_PtName = oDt.Rows(0)("PatientName").ToString()

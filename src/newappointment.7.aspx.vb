@@ -92,10 +92,9 @@ Partial Class PPortal_NewAppointment
             ' j runs 0 to slots, 7 days, matching the SchDate to SchDate.AddDays(slots) range the
             ' tables were loaded for.
             For j = 0 To slots
-                ' SchDate is the week's first day and does not change in this loop. This check
-                ' either ends the loop at j = 0, leaving only the "No Schedule Found" message, or
-                ' never fires. Later days of a week that starts before the limit are still drawn.
-                If (SchDate >= tFromDay) Then
+                ' Each day is checked against the limit; the first day past it ends the week, and
+                ' "No Schedule Found" follows the days already drawn.
+                If (SchDate.AddDays(j) >= tFromDay) Then
 
                     TheadSchAval = False
                     Exit For
@@ -171,11 +170,11 @@ Partial Class PPortal_NewAppointment
                                     If (drDocLeaveTime.Count > 0) Then
                                         DocOnLeave = True
                                         LeaveReason = drDocLeaveTime(0)("DOC_REMARKS").ToString
-                                        DateDif = DateAndTime.DateDiff(DateInterval.Minute, drDocLeaveTime(0)("CSN_STIME"), drDocLeaveTime(0)("CSN_ETIME"))
-                                        ' Leave covers its minutes divided by the slot length plus
-                                        ' one, so the slot at the leave end is skipped too: 60
-                                        ' minutes with 15-minute slots gives 5. Storing the Double
-                                        ' in an Integer rounds it.
+                                        DateDif = DateAndTime.DateDiff(DateInterval.Minute, SlotTime, SlotTime.Date.Add(CDate(drDocLeaveTime(0)("CSN_ETIME")).TimeOfDay))
+                                        ' Leave covers its minutes left from this slot divided by
+                                        ' the slot length plus one, so the slot at the leave end is
+                                        ' skipped too: 60 minutes with 15-minute slots gives 5.
+                                        ' Storing the Double in an Integer rounds it.
                                         RowSpan = (DateDif / sdr("SlotDuation")) + 1
                                     End If
                                 End If
@@ -197,7 +196,7 @@ Partial Class PPortal_NewAppointment
                                     aStrBlock = aStrBlock & " AND [AB_Date] = '" & SchDate.AddDays(j) & "'  "
                                     Dim drAB() As DataRow = dtBlock.Select(aStrBlock)
                                     If drAB.Count > 0 Then
-                                        DateDif = DateAndTime.DateDiff(DateInterval.Minute, drAB(0)("AB_AppFrom"), drAB(0)("AB_AppTo"))
+                                        DateDif = DateAndTime.DateDiff(DateInterval.Minute, SlotTime, SlotTime.Date.Add(CDate(drAB(0)("AB_AppTo")).TimeOfDay))
                                         ' Blocks count one slot more than their length, like
                                         ' leave. The token then moves by RowSpan - 1 plus the
                                         ' increment above, so tokens keep counting every covered
@@ -270,7 +269,7 @@ Partial Class PPortal_NewAppointment
 
                                                 aStrBlock = aStrBlock + " data-mode='F'"
 
-                                                aStrBlock = aStrBlock & " id='divSlot" & SchDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & SlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & TokenNo & "'"
+                                                aStrBlock = aStrBlock & " id='divSlot" & SchDate.AddDays(j).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & SlotTime.ToString("HHmm", System.Globalization.CultureInfo.InvariantCulture) & TokenNo & "'"
                                                 aStrBlock = aStrBlock & " data-token='" & TokenNo & "'"
                                                 aStrBlock = aStrBlock & " data-duration='" & sdr("SlotDuation") & "'"
 
@@ -353,10 +352,9 @@ Partial Class PPortal_NewAppointment
             vSB.AppendLine("<input type='hidden' id='txtCurDate' value='" & SchDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "'/>")
             _responseMessage = vSB.ToString()
         Catch ex As Exception
-            ' Any failure is logged and its message is returned as the response in place of the
-            ' HTML.
+            ' Any failure is logged and thrown on, so the page method fails.
             genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name() & " , Exception: " & ex.Message() & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
-            _responseMessage = ex.Message
+            Throw
         End Try
         Return _responseMessage
 

@@ -81,7 +81,7 @@ Partial Public Class PPortal_NewAppointment
                                         ' A positive doctor teleconsultation fee replaces the row
                                         ' fee and leaves ProFee at zero, so no discount applies to
                                         ' it.
-                                        If Not IsNothing(dtConsultFee) AndAlso Val(dtConsultFee.Rows(0)("ConsultFee").ToString()) > 0 Then
+                                        If Not IsNothing(dtConsultFee) AndAlso dtConsultFee.Rows.Count > 0 AndAlso Val(dtConsultFee.Rows(0)("ConsultFee").ToString()) > 0 Then
                                             Consultfee = Val(dtConsultFee.Rows(0)("ConsultFee").ToString())
                                             teleconsultFee = Val(dtConsultFee.Rows(0)("ConsultFee").ToString())
                                         Else

@@ -100,6 +100,8 @@ Public Class BookingTests
         Dim answer = p.PageMethod("SaveAppointment", data)
         Assert.AreEqual("Error", answer("Status"))
         StringAssert.Contains("OPDCode", answer("Msg"))
+        Assert.AreEqual("Error", p.PageMethod("SaveAppointment", Slot(2, "10:15", "7", "MH01000002")), "a patient the user does not book for")
+        Assert.AreEqual(1, Site.Query("SELECT COUNT(*) FROM Appointment").Rows(0)(0))
     End Sub
 
     <Test>

@@ -149,12 +149,15 @@ Public Class Portal
 
     ''' <summary>A page method called as the page's script calls it; answers "d".</summary>
     Public Function PageMethod(ByVal name As String, ByVal data As Dictionary(Of String, String)) As Object
-        Dim json As New JavaScriptSerializer
-        Dim body As New StringContent(json.Serialize(New Dictionary(Of String, Object) From {{"Data", data}}), System.Text.Encoding.UTF8, "application/json")
-        Dim r = Send(HttpMethod.Post, "/PP/NewAppointment.aspx/" & name, body)
+        Dim r = PageCall(name, data)
         Dim text = r.Content.ReadAsStringAsync().Result
         Assert.AreEqual(HttpStatusCode.OK, r.StatusCode, text)
-        Return json.DeserializeObject(text)("d")
+        Return New JavaScriptSerializer().DeserializeObject(text)("d")
+    End Function
+
+    Public Function PageCall(ByVal name As String, ByVal data As Dictionary(Of String, String)) As HttpResponseMessage
+        Dim body As New StringContent(New JavaScriptSerializer().Serialize(New Dictionary(Of String, Object) From {{"Data", data}}), System.Text.Encoding.UTF8, "application/json")
+        Return Send(HttpMethod.Post, "/PP/NewAppointment.aspx/" & name, body)
     End Function
 
     ''' <summary>The options of a list: value -> text.</summary>

@@ -12,9 +12,22 @@ Public Class SlotTests
     End Sub
 
     Private Function Fill(ByVal method As String, ByVal day As String, Optional ByVal doctor As String = "D001", Optional ByVal page As Integer = 0) As String
-        Return CStr(p.PageMethod(method, New Dictionary(Of String, String) From {{"Date", day}, {"Doctor", doctor}, {"Hospital", "MH01"}, {"Patient", "MH01000001"},
-                                                                               {"patientname", "Ravi Menon"}, {"MobileDevice", "False"}, {"CurPage", CStr(page)}}))
+        Dim d = Data(day, page)
+        d("Doctor") = doctor
+        Return CStr(p.PageMethod(method, d))
     End Function
+
+    Private Function Data(ByVal day As String, Optional ByVal page As Integer = 0) As Dictionary(Of String, String)
+        Return New Dictionary(Of String, String) From {{"Date", day}, {"Doctor", "D001"}, {"Hospital", "MH01"}, {"Patient", "MH01000001"},
+                                                       {"patientname", "Ravi Menon"}, {"MobileDevice", "False"}, {"CurPage", CStr(page)}}
+    End Function
+
+    ''' <summary>Every slot element has an id of its own.</summary>
+    Private Shared Sub IdsDiffer(ByVal html As String)
+        Dim ids = Regex.Matches(html, "id='(divSlot[^']*)'").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+        Assert.IsNotEmpty(ids)
+        Assert.AreEqual(ids.Length, ids.Distinct().Count(), "slot ids")
+    End Sub
 
     Private Shared Function Times(ByVal html As String) As String()
         Return Regex.Matches(html, "data-slot='([^']*)'").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
@@ -40,9 +53,30 @@ Public Class SlotTests
 
     <Test>
     Public Sub J6_LeaveBlockAndHolidayTakeSlots()
-        Assert.AreEqual({"09:00", "09:15", "09:30", "09:45", "11:15", "11:30", "11:45", "12:00"}, Times(Fill("FillSlots", Site.Day(3))), "leave 10:00-11:00")
-        Assert.AreEqual({"09:00", "09:15", "10:15", "10:30", "10:45", "11:15", "11:30", "11:45", "12:00"}, Times(Fill("FillSlots", Site.Day(4))), "block 09:30-10:00")
+        ' Leave 10:00-11:00 and a block 09:30-10:00; then leave from 09:50 and a block from 09:20,
+        ' which end where they end, not their length after the slot.
+        For pass As Integer = 1 To 2
+            Assert.AreEqual({"09:00", "09:15", "09:30", "09:45", "11:15", "11:30", "11:45", "12:00"}, Times(Fill("FillSlots", Site.Day(3))), "leave")
+            Assert.AreEqual({"09:00", "09:15", "10:15", "10:30", "10:45", "11:15", "11:30", "11:45", "12:00"}, Times(Fill("FillSlots", Site.Day(4))), "block")
+            Site.Exec("UPDATE DoctorLeave SET CSN_STIME = replace(CSN_STIME, '10:00', '09:50')")
+            Site.Exec("UPDATE AppBlock SET AB_AppFrom = replace(AB_AppFrom, '09:30', '09:20')")
+        Next
+        Dim week = Fill("FillWeekSlots", Site.Day(1))
+        StringAssert.Contains("data-date='" & Site.Day(3) & "' data-doc='D001' data-slot='11:15'", week)
+        StringAssert.Contains("data-date='" & Site.Day(4) & "' data-doc='D001' data-slot='10:15'", week)
         StringAssert.Contains("Hospital Holiday - Founders Day", Fill("FillSlots", Site.Day(5)))
+    End Sub
+
+    <Test>
+    Public Sub J6_J7_AFailedLookupFailsTheCall()
+        Site.Exec("DROP TABLE Holiday")
+        For Each mode In {0, 1}
+            Site.Exec("UPDATE HospitalSettings SET AppointmentMode = @p0", mode)
+            For Each method In {"FillSlots", "FillWeekSlots"}
+                Dim r = p.PageCall(method, Data(Site.Day(1)))
+                Assert.AreEqual(Net.HttpStatusCode.InternalServerError, r.StatusCode, method & " in mode " & mode)
+            Next
+        Next
     End Sub
 
     <Test>
@@ -71,10 +105,14 @@ Public Class SlotTests
         StringAssert.DoesNotContain("data-date='" & Site.Day(2) & "' data-doc='D001' data-slot='09:15'", html, "booked")
         StringAssert.Contains("data-date='" & Site.Day(2) & "' data-doc='D001' data-slot='09:00'", html)
         StringAssert.DoesNotContain("data-date='" & Site.Day(3) & "' data-doc='D001' data-slot='10:30'", html, "leave")
+        IdsDiffer(html)
         html = Fill("FillWeekSlots", Site.Day(1), page:=1)
         StringAssert.Contains("id='txtCurDate' value='" & Site.Day(8) & "'", html)
         StringAssert.StartsWith(Date.Today.AddDays(8).ToString("dddd", Globalization.CultureInfo.InvariantCulture), Regex.Match(html, "class='ScheduleTitle' style=''>([^<]*)").Groups(1).Value)
-        ' 30 days of advance booking: a week from day 36 has no day.
+        ' 30 days of advance booking: a week from day 29 has one day, a week from day 36 none.
+        html = Fill("FillWeekSlots", Site.Day(1), page:=4)
+        Assert.AreEqual(1, Regex.Matches(html, "class='ScheduleTitle'").Count)
+        StringAssert.Contains("No Schedule Found", html)
         html = Fill("FillWeekSlots", Site.Day(1), page:=5)
         Assert.AreEqual(0, Regex.Matches(html, "class='ScheduleTitle'").Count)
         StringAssert.Contains("No Schedule Found", html)
@@ -114,6 +152,7 @@ Public Class SlotTests
         StringAssert.Contains("You Have Booked", html)
         ' Evening: tokens 1, 3, 5 by 2, fifteen minutes each from 16:00.
         StringAssert.Contains("data-session='EVE' data-token='3' id='divSlot", html)
+        IdsDiffer(html)
         StringAssert.Contains("Doctor on Leave", Fill("FillSlots", Site.Day(3)))
         Assert.AreEqual({"16:00", "16:30", "17:00"}, Times(Fill("FillSlots", Site.Day(3))), "leave of the morning session only")
     End Sub
@@ -126,7 +165,7 @@ Public Class SlotTests
             Book(1, "18:00", "EVE", t, "MH01000002")
             Book(4, "18:00", "EVE", t, "MH01000002")
         Next
-        StringAssert.Contains("data-session='EVE'", Fill("FillSlots", Site.Day(1)))
+        Assert.AreEqual(2, Regex.Matches(Fill("FillSlots", Site.Day(1)), "data-session='EVE'").Count, "the two tokens the session has left")
         StringAssert.DoesNotContain("data-session='EVE'", Fill("FillSlots", Site.Day(4)))
         ' The user holds as many morning tokens as the web offers it.
         For t As Integer = 1 To 5
@@ -144,7 +183,18 @@ Public Class SlotTests
     Public Sub J7_TokenWeekView()
         Site.Exec("UPDATE HospitalSettings SET AppointmentMode = 1")
         Book(2, "09:00", "MOR", 1, "MH01000002")
+        ' Day 1: eight of the evening's ten tokens booked. Day 6: the user holds five morning tokens.
+        For t As Integer = 11 To 18
+            Book(1, "18:00", "EVE", t, "MH01000002")
+        Next
+        For t As Integer = 6 To 10
+            Book(6, "09:00", "MOR", t, "MH01000002", "PORTAL")
+        Next
         Dim html = Fill("FillWeekSlots", Site.Day(1))
+        IdsDiffer(html)
+        Assert.AreEqual(2, Regex.Matches(html, "data-date='" & Site.Day(1) & "' data-doc='D001' data-mode='F' data-session='EVE'").Count)
+        StringAssert.Contains("No Slots Available", html)
+        StringAssert.DoesNotContain("data-date='" & Site.Day(6) & "' data-doc='D001' data-mode='F' data-session='MOR'", html)
         Assert.AreEqual(7, Regex.Matches(html, "class='ScheduleTitle'").Count)
         StringAssert.Contains("Hospital Holiday - Founders Day", html)
         StringAssert.Contains("data-date='" & Site.Day(1) & "' data-doc='D001' data-mode='F' data-session='MOR' data-token='1'", html)

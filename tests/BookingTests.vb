@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>J8, J9: booking a slot or token, and registering a new patient with a booking.</summary>
+''' <summary>Booking a slot or token, and registering a new patient with a booking.</summary>
 <TestFixture>
 Public Class BookingTests
     Private p As Portal
@@ -23,7 +23,7 @@ Public Class BookingTests
     End Function
 
     <Test>
-    Public Sub J8_BooksASlotAndMailsTheSlip()
+    Public Sub BooksASlotAndMailsTheSlip()
         Dim answer = p.PageMethod("SaveAppointment", Slot(2, "10:15", "7"))
         Assert.AreEqual("Success", answer("Status"))
         Assert.AreEqual("Success", answer("MailStat"))
@@ -49,7 +49,7 @@ Public Class BookingTests
     End Sub
 
     <Test>
-    Public Sub J8_BooksForAFamilyMember()
+    Public Sub BooksForAFamilyMember()
         Dim answer = p.PageMethod("SaveAppointment", Slot(2, "11:30", "11", "", "1"))
         Assert.AreEqual("Success", answer("Status"))
         Assert.AreEqual("Meera Menon", answer("PatientName"))
@@ -61,7 +61,7 @@ Public Class BookingTests
     End Sub
 
     <Test>
-    Public Sub J8_BooksATokenGivenOrMade()
+    Public Sub BooksATokenGivenOrMade()
         Site.Exec("UPDATE HospitalSettings SET AppointmentMode = 1")
         Dim data = Slot(1, "16:30", "3")
         data("AppointmentType") = "T"
@@ -78,7 +78,7 @@ Public Class BookingTests
     End Sub
 
     <Test>
-    Public Sub J8_PaymentOnSavesAPendingBooking()
+    Public Sub PaymentOnSavesAPendingBooking()
         Site.Exec("UPDATE PortalSettings SET PSC_PAYMENT = 'Y'")
         p.Open()
         Dim answer = p.PageMethod("SaveAppointment", Slot(2, "10:30", "8"))
@@ -94,7 +94,7 @@ Public Class BookingTests
     End Sub
 
     <Test>
-    Public Sub J8_AFailureAnswersError()
+    Public Sub AFailureAnswersError()
         Dim data = Slot(2, "10:15", "7")
         data.Remove("OPDCode")
         Dim answer = p.PageMethod("SaveAppointment", data)
@@ -105,7 +105,7 @@ Public Class BookingTests
     End Sub
 
     <Test>
-    Public Sub J9_RegistersANewPatientAndBooks()
+    Public Sub RegistersANewPatientAndBooks()
         Dim data = Slot(2, "11:45", "12")
         For Each kv In {"PtName=Anu Joseph", "SaCode=MS", "Gender=F", "dob=02/03/1990", "LoAdd1=7 Hill Road", "LoAdd2=", "LoAdd3=", "LoAdd4=", "City=EKM",
                         "LoPin=682011", "PrAdd1=7 Hill Road", "PrAdd2=", "PrAdd3=", "PrAdd4=", "PrPin=682011", "Nationality=IN", "Religion=CHR",

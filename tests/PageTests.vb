@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.Http
 Imports System.Text.RegularExpressions
 
-''' <summary>J1-J5: the page as a signed-in portal user opens it and posts it back.</summary>
+''' <summary>The page as a signed-in portal user opens it and posts it back.</summary>
 <TestFixture>
 Public Class PageTests
 
@@ -12,7 +12,7 @@ Public Class PageTests
     End Sub
 
     <Test>
-    Public Sub J1_OpensWithEveryListFilled()
+    Public Sub OpensWithEveryListFilled()
         Dim p = Portal.SignedIn()
         Assert.AreEqual({"MH01000001", ""}, p.Options("cmbPatient").Keys.ToArray(), "active linked patients")
         StringAssert.Contains("data-memberid=""1"" data-patname=""Meera Menon""", p.Html)
@@ -35,14 +35,14 @@ Public Class PageTests
     End Sub
 
     <Test>
-    Public Sub J1_WithoutSignInGoesToSignIn()
+    Public Sub WithoutSignInGoesToSignIn()
         Dim r = New Portal().Send(HttpMethod.Get, "/PP/NewAppointment.aspx")
         Assert.AreEqual(HttpStatusCode.Found, r.StatusCode)
         StringAssert.EndsWith("/Login.aspx", r.Headers.Location.ToString())
     End Sub
 
     <Test>
-    Public Sub J2_LocationListsItsHospitalsAndTheirDoctors()
+    Public Sub LocationListsItsHospitalsAndTheirDoctors()
         Site.Exec("UPDATE PortalSettings SET PSN_APPAMOUNT = 75, PSC_APPFEETYPE = 'V' WHERE PSC_MHCODE = 'MH02'")
         Dim p = Portal.SignedIn()
         p.PostBack("cmbLocation", New Dictionary(Of String, String) From {{"cmbLocation", "CHENNAI"}})
@@ -66,7 +66,7 @@ Public Class PageTests
     End Sub
 
     <Test>
-    Public Sub J3_HospitalFillsItsDoctorsAndPatients()
+    Public Sub HospitalFillsItsDoctorsAndPatients()
         Dim p = Portal.SignedIn()
         p.PostBack("cmbHospital", New Dictionary(Of String, String) From {{"cmbHospital", "MH02"}})
         Assert.AreEqual({"0", "D001", "D003"}, p.Options("cmbDoctor").Keys.ToArray())
@@ -84,7 +84,7 @@ Public Class PageTests
     End Sub
 
     <Test>
-    Public Sub J4_SpecialityListsItsDoctorsAndStaysChosen()
+    Public Sub SpecialityListsItsDoctorsAndStaysChosen()
         Dim p = Portal.SignedIn()
         p.PostBack("cmbSpeciality", New Dictionary(Of String, String) From {{"cmbSpeciality", "CAR"}})
         Assert.AreEqual({"0", "D002"}, p.Options("cmbDoctor").Keys.ToArray())
@@ -108,7 +108,7 @@ Public Class PageTests
     End Sub
 
     <Test>
-    Public Sub J5_DoctorPanelShowsTheChosenDoctor()
+    Public Sub DoctorPanelShowsTheChosenDoctor()
         Dim p = Portal.SignedIn()
         Dim delta = p.AsyncPostBack("btnloaddrdata", New Dictionary(Of String, String) From {{"cmbDoctor", "D002"}})
         StringAssert.Contains(">Beena Thomas</div>", delta)

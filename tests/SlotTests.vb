@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>J6, J7: day and week views of slots (slot mode) and tokens (token mode).</summary>
+''' <summary>Day and week views of slots (slot mode) and tokens (token mode).</summary>
 <TestFixture>
 Public Class SlotTests
     Private p As Portal
@@ -41,7 +41,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J6_DayViewOffersFreeSlots()
+    Public Sub DayViewOffersFreeSlots()
         Dim html = Fill("FillSlots", Site.Day(2))
         StringAssert.Contains(Date.Today.AddDays(2).ToString("dd MMMM yyyy", Globalization.CultureInfo.InvariantCulture), html)
         Dim t = Times(html)
@@ -52,7 +52,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J6_LeaveBlockAndHolidayTakeSlots()
+    Public Sub LeaveBlockAndHolidayTakeSlots()
         ' Leave 10:00-11:00 and a block 09:30-10:00; then leave from 09:50 and a block from 09:20,
         ' which end where they end, not their length after the slot.
         For pass As Integer = 1 To 2
@@ -68,7 +68,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J6_J7_AFailedLookupFailsTheCall()
+    Public Sub AFailedLookupFailsTheCall()
         Site.Exec("DROP TABLE Holiday")
         For Each mode In {0, 1}
             Site.Exec("UPDATE HospitalSettings SET AppointmentMode = @p0", mode)
@@ -80,7 +80,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J6_DateDoctorAndLimitRules()
+    Public Sub DateDoctorAndLimitRules()
         StringAssert.Contains("Invalid date selection, Appointment only for future date", Fill("FillSlots", Site.Day(0)))
         StringAssert.Contains("Invalid date selection, Appointment only for future date", Fill("FillSlots", Site.Day(-1)))
         StringAssert.Contains("Please select any doctor for booking", Fill("FillSlots", Site.Day(2), "0"))
@@ -98,7 +98,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J7_WeekViewPagesAndStopsAtTheLimit()
+    Public Sub WeekViewPagesAndStopsAtTheLimit()
         Dim html = Fill("FillWeekSlots", Site.Day(1))
         Assert.AreEqual(7, Regex.Matches(html, "class='ScheduleTitle'").Count)
         StringAssert.Contains("Hospital Holiday - Founders Day", html)
@@ -119,7 +119,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J7_WeekViewBlocksOnlyTheBlockedDay()
+    Public Sub WeekViewBlocksOnlyTheBlockedDay()
         ' The seed blocks 09:30-10:00 on day 4 alone; day 5 is a holiday.
         Dim html = Fill("FillWeekSlots", Site.Day(1))
         For Each d In {1, 2, 3, 6, 7}
@@ -129,7 +129,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J7_WeekViewKeepsGraceDaysUnbookable()
+    Public Sub WeekViewKeepsGraceDaysUnbookable()
         Site.Exec("UPDATE PortalSettings SET PSN_APPGRACEDAY = 2")
         p.Open()
         Dim html = Fill("FillWeekSlots", Site.Day(1))
@@ -139,7 +139,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J6_TokenDayViewOffersSessionTokens()
+    Public Sub TokenDayViewOffersSessionTokens()
         Site.Exec("UPDATE HospitalSettings SET AppointmentMode = 1")
         Book(1, "09:10", "MOR", 2, "MH01000002")
         Book(1, "09:20", "MOR", 3, "MH01000001")
@@ -158,7 +158,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J6_TokenSessionsFillUp()
+    Public Sub TokenSessionsFillUp()
         Site.Exec("UPDATE HospitalSettings SET AppointmentMode = 1")
         ' Eight of the evening's ten tokens booked: on day 4 two more are blocked, so it is full.
         For t As Integer = 11 To 18
@@ -180,7 +180,7 @@ Public Class SlotTests
     End Sub
 
     <Test>
-    Public Sub J7_TokenWeekView()
+    Public Sub TokenWeekView()
         Site.Exec("UPDATE HospitalSettings SET AppointmentMode = 1")
         Book(2, "09:00", "MOR", 1, "MH01000002")
         ' Day 1: eight of the evening's ten tokens booked. Day 6: the user holds five morning tokens.

@@ -76,11 +76,11 @@ Partial Public Class PPortal_NewAppointment
                 oAppointmentDTO.ApBk_AppFrom = frmTm
                 oAppointmentDTO.ApBk_AppTo = toTm
                 oAppointmentDTO.ApBk_ScheduleSerial = Data("Schedule").ToString()
-                oAppointmentDTO.ApBk_AppMode = 0
+                oAppointmentDTO.ApBk_AppMode = HospitalSettingsDto.AppointmentModes.Schedule
                 oAppointmentDTO.ApBk_AppToken = Data("SlotToken")
             ElseIf Data("AppointmentType") = "T" Then
                 oAppointmentDTO.ApBk_SessionCode = Trim(Data("Session"))
-                oAppointmentDTO.ApBk_AppMode = 1
+                oAppointmentDTO.ApBk_AppMode = HospitalSettingsDto.AppointmentModes.Token
                 _HospitalCode = Data("HosCode").ToString()
                 oAppointmentDTO.ApBk_AppFrom = Data("AppointmentTime")
                 oAppointmentDTO.ApBk_AppTo = Data("AppointmentTime")

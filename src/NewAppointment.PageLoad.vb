@@ -11,11 +11,9 @@ Partial Public Class PPortal_NewAppointment
     Public Shared PaymentGatewayStat As String = "N"
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim genFunc = New GenFunction
-        genFunc.CheckPotalSession()
-        Dim hospitalSettingDto As New HospitalSettingsDto
+        _genFun.CheckPotalSession()
         Dim sBLL As New SettingsBLL
-        hospitalSettingDto = sBLL.GetHospitalSettings()
+        Dim hospitalSettingDto As HospitalSettingsDto = sBLL.GetHospitalSettings()
         If (hospitalSettingDto.AppointmentMode = HospitalSettingsDto.AppointmentModes.StandardOnly) Then
             hidapptype.Value = "S"
         Else
@@ -50,16 +48,15 @@ Partial Public Class PPortal_NewAppointment
                     newpat = "N"
                 End If
                 FillDoctor()
-                Dim GraceDays As Double = Val(_GraceDays)
                 ' This uses the same dd/MM/yyyy pattern that ConvertToDate parses below, so the
                 ' fee is worked out for the date shown.
-                txtDate.Value = DateTime.Today.AddDays(GraceDays).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
-                hidGraceDays.Value = CInt(GraceDays)
-                Dim avserBooKDayDt As DataTable = (New PortalUserBLL()).GetAdvanceBookingParameter(Session("HoCode"))
+                txtDate.Value = DateTime.Today.AddDays(_GraceDays).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+                hidGraceDays.Value = CInt(_GraceDays)
+                Dim advanceBookingDt As DataTable = (New PortalUserBLL()).GetAdvanceBookingParameter(Session("HoCode"))
                 ' The advance-booking limit is set only when the hospital has a non-null value.
                 ' Otherwise the field keeps its existing value.
-                If (Not IsNothing(avserBooKDayDt) AndAlso avserBooKDayDt.Rows.Count > 0 AndAlso Not IsDBNull(avserBooKDayDt.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS"))) Then
-                    hidadvbookdays.Value = CInt(avserBooKDayDt.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS"))
+                If (Not IsNothing(advanceBookingDt) AndAlso advanceBookingDt.Rows.Count > 0 AndAlso Not IsDBNull(advanceBookingDt.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS"))) Then
+                    hidadvbookdays.Value = CInt(advanceBookingDt.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS"))
                 End If
                 hidviewType.Value = "D"
             End If
@@ -105,10 +102,10 @@ Partial Public Class PPortal_NewAppointment
                 hoCode = Session("HoCode")
             End If
             Dim bll = New PortalUserBLL()
-            Dim PtDt As DataTable = bll.GetPortalSettings(hoCode)
-            If Not IsNothing(PtDt) Then
-                If PtDt.Rows.Count > 0 Then
-                    Dim rows As DataRow() = PtDt.Select()
+            Dim settingsDt As DataTable = bll.GetPortalSettings(hoCode)
+            If Not IsNothing(settingsDt) Then
+                If settingsDt.Rows.Count > 0 Then
+                    Dim rows As DataRow() = settingsDt.Select()
                     PaymentGatewayStat = rows(0)("PSC_PAYGATEWAY")
                     PaymentEnabled = rows(0)("PSC_PAYMENT")
                     _GraceDays = rows(0)("PSN_APPGRACEDAY")
@@ -151,11 +148,10 @@ Partial Public Class PPortal_NewAppointment
             Dim mhBLL As New MultiHospitalBLL()
             Dim hBLL As New HospitalBLL()
             Dim criteria1 As New Criteria
-            Dim hDto As New HospitalDto
             ' The default hospital is read before the Active filter is added to criteria1, so it
             ' is the first row of an unfiltered lookup. If that lookup returns no rows, the method
             ' fails before binding.
-            hDto = hBLL.Retrieve(criteria1)(0)
+            Dim hDto As HospitalDto = hBLL.Retrieve(criteria1)(0)
             If location.Trim().Length > 0 Then
                 criteria1.Add("Active", "=", "Y", "AND ")
                 criteria1.Add("Location", "LIKE", location.ToUpper(), "")
@@ -194,8 +190,7 @@ Partial Public Class PPortal_NewAppointment
     Private Sub FillPatient()
         Try
             Dim pBll As New PortalUserBLL()
-            Dim PtDt As New DataTable
-            PtDt = pBll.GetLinkedPatients(Session("PortalUserCode"))
+            Dim PtDt As DataTable = pBll.GetLinkedPatients(Session("PortalUserCode"))
             If PtDt.Rows.Count > 0 Then
                 ' Only links with PPN_ACTIVE=1 are offered for booking.
                 Dim activeDrS = PtDt.Select("PPN_ACTIVE=1")
@@ -242,8 +237,7 @@ Partial Public Class PPortal_NewAppointment
     Private Sub FillPatientMemberId()
         Try
             Dim pBll As New PortalUserBLL()
-            Dim PtDt As New DataTable
-            PtDt = pBll.GetLinkedPatients(Session("PortalUserCode"))
+            Dim PtDt As DataTable = pBll.GetLinkedPatients(Session("PortalUserCode"))
             If PtDt.Rows.Count > 0 Then
                 Dim activeDrS = PtDt.Select("PPN_ACTIVE=1")
                 If activeDrS.Count > 0 Then
@@ -278,15 +272,14 @@ Partial Public Class PPortal_NewAppointment
             Dim c1 As New Criteria
             c1.Clear()
             c1.Add("Active", "=", "Y", "")
-            Dim dt As New DataTable
-            dt = spBll.RetrieveAsDt(c1)
-            Dim FinalDt As New DataTable
+            Dim dt As DataTable = spBll.RetrieveAsDt(c1)
+            Dim FinalDt As DataTable
             If SpCode.Trim().Length > 0 Then
                 ' SpCode is placed unquoted inside IN (...), so callers pass a ready
                 ' comma-separated list of codes.
-                Dim SEl = dt.Select("[SpCode] IN (" & SpCode & ")")
-                If SEl.Count > 0 Then
-                    FinalDt = SEl.CopyToDataTable
+                Dim specialityRows = dt.Select("[SpCode] IN (" & SpCode & ")")
+                If specialityRows.Count > 0 Then
+                    FinalDt = specialityRows.CopyToDataTable
                     cmbSpeciality.DataSource = FinalDt
                 End If
             Else

@@ -10,7 +10,7 @@ Partial Class PPortal_NewAppointment
     Private Sub FillDoctor(Optional ByVal SpecialityCode As String = "")
         Try
             Dim _doctors As DataTable
-            Dim _tempoary As DataTable
+            Dim _webDoctors As DataTable
             Dim _drdata As DataTable
             Dim _doctorBll As New DoctorBLL
             Dim _criteria As New Cylaza.Mediware.CAS.Core.Criteria
@@ -23,7 +23,6 @@ Partial Class PPortal_NewAppointment
 
             cmbDoctor.Items.Clear()
 
-            _tempoary = New DataTable
             ' A central hospital reads doctors for the selected hospital through the
             ' multi-hospital call. Otherwise active doctors come from the local doctor table.
             If _hospital.CentralHospital Then
@@ -40,8 +39,8 @@ Partial Class PPortal_NewAppointment
                             Dim _row As DataRow() = _drdata.Select("[DON_WEBTIMEAPPCOUNT] > 0 AND [DOC_NOTINAPPOIMENT]='N' AND [DOC_ENABLEWEBAPP]='Y'", "DocName")
                             If Not IsNothing(_row) Then
                                 If _row.Count > 0 Then
-                                    _tempoary = _row.CopyToDataTable()
-                                    cmbDoctor.DataSource = _tempoary
+                                    _webDoctors = _row.CopyToDataTable()
+                                    cmbDoctor.DataSource = _webDoctors
                                 End If
                             End If
                         ElseIf hidapptype.Value = "T" Then
@@ -87,8 +86,8 @@ Partial Class PPortal_NewAppointment
                             Dim _row As DataRow() = _doctors.Select("[DON_WEBTIMEAPPCOUNT] > 0")
                             If Not IsNothing(_row) Then
                                 If _row.Count > 0 Then
-                                    _tempoary = _row.CopyToDataTable()
-                                    cmbDoctor.DataSource = _tempoary
+                                    _webDoctors = _row.CopyToDataTable()
+                                    cmbDoctor.DataSource = _webDoctors
                                 End If
                             End If
                         ElseIf hidapptype.Value = "T" Then
@@ -122,24 +121,23 @@ Partial Class PPortal_NewAppointment
             cmbDoctor.DataValueField = "DoCode"
             cmbDoctor.DataBind()
             ' Index 0 is a placeholder with value "0", so SelectedIndex 0 means no doctor chosen.
-            cmbDoctor.Items.Insert(0, New ListItem("--Select Doctor--", CStr(0)))
+            cmbDoctor.Items.Insert(0, New ListItem("--Select Doctor--", "0"))
             cmbDoctor.SelectedIndex = 0
 
-            Dim _resultDnS As DataTable
-            _resultDnS = New PortalUserBLL().GetDefaultSettingsForUser(Session("PortalUserCode"), cmbPatient.SelectedValue)
+            Dim _userDefaults As DataTable = New PortalUserBLL().GetDefaultSettingsForUser(Session("PortalUserCode"), cmbPatient.SelectedValue)
 
             ' This is Nothing when no row matched a filter above, and then the default doctor and
             ' speciality list are skipped.
             Dim _resultDoc As DataTable = cmbDoctor.DataSource
-            If Not IsNothing(_resultDnS) Then
-                If _resultDnS.Rows.Count > 0 Then
-                    If Not IsDBNull(_resultDnS.Rows(0)("PUC_DOCODE")) Then
+            If Not IsNothing(_userDefaults) Then
+                If _userDefaults.Rows.Count > 0 Then
+                    If Not IsDBNull(_userDefaults.Rows(0)("PUC_DOCODE")) Then
                         If Not IsNothing(_resultDoc) Then
                             ' The saved default doctor is applied only if it is among the bound
                             ' rows. Setting SelectedValue to a value not in Items throws.
-                            Dim result As Integer = _resultDoc.Select("[DOCODE]='" & _resultDnS.Rows(0)("PUC_DOCODE") & "'").Count()
+                            Dim result As Integer = _resultDoc.Select("[DOCODE]='" & _userDefaults.Rows(0)("PUC_DOCODE") & "'").Count()
                             If (result > 0) Then
-                                cmbDoctor.SelectedValue = _resultDnS.Rows(0)("PUC_DOCODE")
+                                cmbDoctor.SelectedValue = _userDefaults.Rows(0)("PUC_DOCODE")
                             End If
                         End If
                     Else
@@ -172,21 +170,21 @@ Partial Class PPortal_NewAppointment
             ' change.
             If SpecialityCode.Trim.Length > 0 Then
                 _criteria.Clear()
-                Dim _resultDDoc As DataTable = _doctorBll.GetMultiHospitalDoctors(_criteria, cmbHospital.SelectedValue)
+                Dim _hospitalDoctors As DataTable = _doctorBll.GetMultiHospitalDoctors(_criteria, cmbHospital.SelectedValue)
                 If hidapptype.Value = "S" Then
-                    Dim _row As DataRow() = _resultDDoc.Select("[DON_WEBTIMEAPPCOUNT] > 0 AND [DOC_NOTINAPPOIMENT]='N'")
+                    Dim _row As DataRow() = _hospitalDoctors.Select("[DON_WEBTIMEAPPCOUNT] > 0 AND [DOC_NOTINAPPOIMENT]='N'")
                     If Not IsNothing(_row) Then
                         If _row.Count > 0 Then
-                            _tempoary = _row.CopyToDataTable()
-                            cmbDoctor.DataSource = _tempoary
+                            _webDoctors = _row.CopyToDataTable()
+                            cmbDoctor.DataSource = _webDoctors
 
-                            Dim _DSSpeList As String = ""
-                            For Each row As DataRow In _tempoary.Rows
-                                _DSSpeList = _DSSpeList & "'" & row("SpCode").ToString() & "', "
+                            Dim _webSpeList As String = ""
+                            For Each row As DataRow In _webDoctors.Rows
+                                _webSpeList = _webSpeList & "'" & row("SpCode").ToString() & "', "
                             Next
                             Dim _trimChars = New Char() {","c, " "c}
-                            _DSSpeList = _DSSpeList.TrimEnd(_trimChars)
-                            FillSpeciality(_DSSpeList)
+                            _webSpeList = _webSpeList.TrimEnd(_trimChars)
+                            FillSpeciality(_webSpeList)
                         End If
                     End If
                 End If
@@ -203,10 +201,8 @@ Partial Class PPortal_NewAppointment
 
     Private Sub FillLocation()
         Try
-            Dim _hospitalBLL As New HospitalBLL
             Dim _multihospitalBLL As New MultiHospitalBLL
             Dim cmd As String = ""
-            Dim _hospOb As New HospitalDto
             cmbLocation.DataSource = _multihospitalBLL.GetLocation(cmd)
             cmbLocation.DataTextField = "location"
             cmbLocation.DataValueField = "location"
@@ -237,14 +233,12 @@ Partial Class PPortal_NewAppointment
             ' that hospital before the doctors are filled.
             If Not IsNothing(ViewState("_DistributedDB")) Then
                 If ViewState("_DistributedDB") = "Y" Then
-                    Dim _Ohocode As String = Session("HoCode")
                     Session("HoCode") = cmbHospital.SelectedValue
                     Dim _portalUser As PortalUserDto
                     _portalUser = New PortalUserBLL().ValidateAndInsertUser(Session("Uname").ToString.Trim, Session("Pwd").ToString.Trim)
 
                     If Not IsNothing(_portalUser) Then
-                        If DirectCast(_portalUser, DTO).UserCode <> "" Then
-                            Session.Add("PortalUserCode", _portalUser.PunCode)
+                        If _portalUser.UserCode <> "" Then
                             Session.Add("PortalUserCode", _portalUser.PunCode)
                             Session.Add("PortalUserName", _portalUser.UserName)
                             If Not IsDBNull(_portalUser.PatientNo) Then Session.Add("PortalPatient", _portalUser.PatientNo)
@@ -294,7 +288,7 @@ Partial Class PPortal_NewAppointment
     <WebMethod()> _
     Public Shared Function FillSlots(ByVal Data As Dictionary(Of String, String)) As String
         Dim _SetBll As New SettingsBLL
-        Dim _hospSetting As New HospitalSettingsDto
+        Dim _hospSetting As HospitalSettingsDto
         Dim _genFun As New GenFunction
         Dim _APdate As Date
         Dim _strText As String
@@ -326,7 +320,7 @@ Partial Class PPortal_NewAppointment
     <WebMethod()> _
     Public Shared Function FillWeekSlots(ByVal Data As Dictionary(Of String, String)) As String
         Dim _SetBll As New SettingsBLL
-        Dim _hospSetting As New HospitalSettingsDto
+        Dim _hospSetting As HospitalSettingsDto
         Dim _genFun As New GenFunction
         Dim _APdate As Date
         Dim _strText As String

@@ -27,28 +27,27 @@ Partial Class PPortal_NewAppointment
         Dim gen As New GenFunction
         Dim schBLL As New ScheduleBLL
         Dim Appobj As New AppointmentBLL
-        Dim DocBLL As New DoctorBLL
         Dim ABBLL As New AppBlockBLL
         Dim dttbl As New DataTable
         Dim dtbookedslots As New DataTable
         Dim dtblockslot As New DataTable
         Dim ApointmentCriteria As New Criteria
         Dim Token As Integer = 1
-        Dim slotcount, Session As Integer
-        Dim commcancel As String = ""
+        Dim minutes, slotsToSkip As Integer
+        Dim leaveRemarks As String = ""
         Dim slotfound As Boolean = False
 
         Dim _str As String = ""
 
         Dim freeslotfound As Boolean = False
-        Dim conflictblock As Boolean = False
+        Dim onLeave As Boolean = False
 
 
-        Dim alert, Holidf As Boolean
+        Dim alert, isHoliday As Boolean
         Dim Holidaymess As String = ""
         alert = False
-        Holidf = False
-        Dim hisdate As String
+        isHoliday = False
+        Dim holidayDateText As String
 
         Dim str As New StringBuilder
         Try
@@ -75,7 +74,7 @@ Partial Class PPortal_NewAppointment
 
             If dttbl.Rows.Count > 0 Then
 
-                Dim cblk As DataTable = New AppointmentBLL().GetDoctorsLeaveFortheDay(Data("Doctor"), sdate, Data("Hospital"))
+                Dim leaveDt As DataTable = New AppointmentBLL().GetDoctorsLeaveFortheDay(Data("Doctor"), sdate, Data("Hospital"))
                 Dim hosptabl As DataTable = New AppointmentBLL().GetHospitalHolidays(Data("Hospital").Trim)
                 If Not IsNothing(hosptabl) Then
                     If hosptabl.Rows.Count > 0 Then
@@ -84,12 +83,12 @@ Partial Class PPortal_NewAppointment
                             ' Going through a dd/MM/yyyy string keeps only the day part, so the
                             ' exact compare with sdate, which is always midnight, matches a
                             ' holiday at any time of day.
-                            hisdate = gen.GetDateString(dr1("HOD_DATE"), "dd/MM/yyyy")
+                            holidayDateText = gen.GetDateString(dr1("HOD_DATE"), "dd/MM/yyyy")
                             Dim Holidaydate As Date
-                            gen.ConvertToDate(hisdate, Holidaydate, "dd/MM/yyyy")
+                            gen.ConvertToDate(holidayDateText, Holidaydate, "dd/MM/yyyy")
 
                             If Date.Compare(sdate, Holidaydate) = 0 Then
-                                Holidf = True
+                                isHoliday = True
                                 Holidaymess = If(Not IsDBNull(dr1("HOC_DESC")), dr1("HOC_DESC"), "")
                                 Exit For
                             End If
@@ -97,11 +96,11 @@ Partial Class PPortal_NewAppointment
                     End If
                 End If
 
-                If Holidf = True Then
+                If isHoliday = True Then
                     str.Append("<div class='NoSlots'>Hospital Holiday" & " - " & Holidaymess & "</div>")
                     ' The jump skips the slot list and the hidden txtCurDate input. The overflow
                     ' div is never opened on this path, so nothing is left unclosed.
-                    GoTo myblock
+                    GoTo EndOfView
                 Else
                     str.Append("<div style='overflow:auto;'>")
                 End If
@@ -147,27 +146,27 @@ Partial Class PPortal_NewAppointment
                         Dim curtime As Double = Val(dtLoopDay.ToString("HHmm", Globalization.CultureInfo.InvariantCulture))
                         Dim exp As String = "[DO_CODE]='" & FilterLiteral(Data("Doctor")) & "' AND " & curtime & " >= [ST_TIME] AND " & curtime & "<=[EN_TIME] "
 
-                        If cblk.Rows.Count > 0 Then
-                            Dim drm As DataRow() = cblk.Select(exp)
-                            If drm.Count > 0 Then
-                                conflictblock = True
-                                commcancel = drm(0)("DOC_REMARKS").ToString
+                        If leaveDt.Rows.Count > 0 Then
+                            Dim leaveRows As DataRow() = leaveDt.Select(exp)
+                            If leaveRows.Count > 0 Then
+                                onLeave = True
+                                leaveRemarks = leaveRows(0)("DOC_REMARKS").ToString
 
                                 ' Leave covers the rest of its interval plus one slot, measured
                                 ' from the current slot. For example, 09:00-10:00 with 15-minute
                                 ' slots gives 60/15+1 = 5 slots at 09:00, so the loop jumps 75
                                 ' minutes. Assigning to the Integer rounds a fractional result,
                                 ' so 50/15 gives 3+1 = 4.
-                                slotcount = DateDiff(DateInterval.Minute, dtLoopDay, dtLoopDay.Date.Add(CDate(drm(0)("CSN_ETIME")).TimeOfDay))
-                                Session = (slotcount / schRow("SlotDuation")) + 1
+                                minutes = DateDiff(DateInterval.Minute, dtLoopDay, dtLoopDay.Date.Add(CDate(leaveRows(0)("CSN_ETIME")).TimeOfDay))
+                                slotsToSkip = (minutes / schRow("SlotDuation")) + 1
 
                             End If
                         End If
 
-                        If conflictblock Then
+                        If onLeave Then
 
                             ' Cleared so the next slot is checked against leave on its own.
-                            conflictblock = False
+                            onLeave = False
                         Else
 
                             Dim expblk As String = ""
@@ -182,25 +181,25 @@ Partial Class PPortal_NewAppointment
                             expblk += Val(dtLoopDay.ToString("HHmm", Globalization.CultureInfo.InvariantCulture)) & " <= [AB_AppNTo] "
                             Dim drBlock As DataRow() = dtblockslot.Select(expblk)
                             If drBlock.Count > 0 Then
-                                slotcount = DateDiff(DateInterval.Minute, dtLoopDay, dtLoopDay.Date.Add(CDate(drBlock(0)("AB_AppTo")).TimeOfDay))
-                                Session = (slotcount / schRow("SlotDuation")) + 1
-                                If Session > 1 Then
+                                minutes = DateDiff(DateInterval.Minute, dtLoopDay, dtLoopDay.Date.Add(CDate(drBlock(0)("AB_AppTo")).TimeOfDay))
+                                slotsToSkip = (minutes / schRow("SlotDuation")) + 1
+                                If slotsToSkip > 1 Then
                                     ' Token is advanced by the extra slots skipped, so later
                                     ' tokens keep matching their slot position. For example, a
                                     ' 10:00-10:30 block with 15-minute slots skips 3 slots and
                                     ' adds 2 here.
-                                    Token = Token + Session - 1
+                                    Token = Token + slotsToSkip - 1
                                 End If
                                 _str = ""
                             ElseIf dtLoopDay >= schRow("BreakStartTime") And dtLoopDay < schRow("BreakEndTime") Then ' if doctor on Break
 
-                                slotcount = DateDiff(DateInterval.Minute, schRow("BreakStartTime"), schRow("BreakEndTime"))
+                                minutes = DateDiff(DateInterval.Minute, schRow("BreakStartTime"), schRow("BreakEndTime"))
                                 ' There is no +1 here, because the break end is exclusive in the
                                 ' check above. For example, 13:00-14:00 with 15-minute slots gives
                                 ' 4, so slots resume at 14:00.
-                                Session = slotcount / schRow("SlotDuation")
-                                If Session > 1 Then
-                                    Token = Token + Session - 1
+                                slotsToSkip = minutes / schRow("SlotDuation")
+                                If slotsToSkip > 1 Then
+                                    Token = Token + slotsToSkip - 1
                                 End If
                                 _str = ""
                             Else
@@ -243,7 +242,7 @@ Partial Class PPortal_NewAppointment
                                         End If
                                     End If
                                     ' A booked slot always advances by exactly one slot.
-                                    Session = 1
+                                    slotsToSkip = 1
                                 Else ' If Slot is Free
                                     freeslotfound = True
                                     _str = "data-date='" & schRow("datestring") & "'"
@@ -279,15 +278,15 @@ Partial Class PPortal_NewAppointment
                                     End If
 
                                     str.AppendLine("<div class='clear'></div></div>")
-                                    Session = 1
+                                    slotsToSkip = 1
                                 End If
 
                             End If
                         End If
-                        ' A break shorter than one slot gives Session 0. That would add 0 minutes
+                        ' A break shorter than one slot gives slotsToSkip 0. That would add 0 minutes
                         ' and never leave the While loop.
-                        If Session = 0 Then Session = 1
-                        dtLoopDay = dtLoopDay.AddMinutes(schRow("SlotDuation") * Session)
+                        If slotsToSkip = 0 Then slotsToSkip = 1
+                        dtLoopDay = dtLoopDay.AddMinutes(schRow("SlotDuation") * slotsToSkip)
 
                     End While
                     str.AppendLine("<div class='WCPer' style='height:50px;float:left;'>&nbsp;</div>")
@@ -326,7 +325,7 @@ Partial Class PPortal_NewAppointment
             str.AppendLine("<input type='hidden' id='txtCurDate' value='" & sdate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture) & "'/>")
 
 
-myblock:
+EndOfView:
         Catch ex As Exception
             ' The error is logged with the request URL and thrown on, so the page method fails.
             gen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")

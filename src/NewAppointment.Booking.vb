@@ -20,7 +20,6 @@ Partial Public Class PPortal_NewAppointment
     <WebMethod()>
     Public Shared Function SaveAppointment(Data As Dictionary(Of String, String))
         Dim oAppointmentDTO As New AppointmentDto
-        Dim oAppointmentBLL As AppointmentBLL
         Dim oAppointment As New AppointmentDto
         Dim oGenFunction As New GenFunction
         Try
@@ -113,12 +112,10 @@ Partial Public Class PPortal_NewAppointment
                 oAppointmentDTO.ApBk_Appteleconsultation = "Y"
             End If
             Dim oPortalAppBLL As PortalUserBLL
-            Dim oPortalDTO As New PortalUserDto
             oAppointment = New AppointmentDto
             If HttpContext.Current.Session("Payment") = "N" Then
                 oPortalAppBLL = New PortalUserBLL
                 oAppointment = oPortalAppBLL.GenerateNewAppointment(oAppointmentDTO, False, False, Nothing, "", "Y")
-                oAppointmentBLL = New AppointmentBLL
 
                 If oAppointment.ApBk_SLNO <> 0 Then
                     If HttpContext.Current.Session("Payment") = "Y" Then
@@ -128,7 +125,6 @@ Partial Public Class PPortal_NewAppointment
                     End If
 
                     Dim _mailtat As String = ""
-                    Dim _SlipData As String = ""
 
                     If SendApntSlipAsMail(oAppointment.ApBk_SLNO, oAppointment.ApBk_AppHospitalCode) = True Then
                         _mailtat = "Success"
@@ -208,7 +204,6 @@ Partial Public Class PPortal_NewAppointment
 
                     If oAppointment.ApBk_SLNO <> 0 Then
                         Dim Speacility As String = "", DrName As String = "", _mailtat As String = "Success"
-                        Dim _SlipData As String = ""
                         Dim Subwhere As String = " A.Do_Code = '" & Replace(oAppointment.ApBk_DoctorCode, "'", "''") & "' "
 
 
@@ -264,7 +259,7 @@ Partial Public Class PPortal_NewAppointment
 
             Dim _pDetail As New Dictionary(Of String, String)
             _pDetail.Add("Status", "Error")
-            _pDetail.Add("Msg", ex.Message.ToString)
+            _pDetail.Add("Msg", ex.Message)
             Return _pDetail
 
         End Try
@@ -274,17 +269,13 @@ Partial Public Class PPortal_NewAppointment
         Dim oGenFunc As New GenFunction
         Try
             Dim oAppointmentBLL As AppointmentBLL
-            Dim Subwhere As String = ""
 
 
             Dim oPBLL As PortalUserBLL = New PortalUserBLL
             Dim oPUser As New DataTable
             oPUser = oPBLL.UserDetails(HttpContext.Current.Session("PortalUserCode"))
-            Dim subject As String = ""
 
-            Dim oGn As GenFunction = New GenFunction()
-
-            oGn.CheckPotalSession()
+            oGenFunc.CheckPotalSession()
 
 
             oAppointmentBLL = New AppointmentBLL
@@ -349,17 +340,12 @@ Partial Public Class PPortal_NewAppointment
     End Function
 
     Private Shared Function HospitalInformationIncReport(ByRef _FileData As String) As Boolean
-        Dim oOpConsultDTO As New OpConsultDto
-        Dim oOpConsultBLL As New OpConsultBLL
         Dim odt As New DataTable
         Dim oHospitalBLL As New HospitalBLL
         Try
             odt = oHospitalBLL.RetrieveAsDt()
 
-            Dim oPatientBLL As New PatientBLL
-            Dim _Table As New DataTable
             Dim _HosInfo As String = ""
-            Dim Address1 As String = ""
             _FileData = _FileData.Replace("[HosptialName]", odt.Rows(0)("HospitalName"))
             If Not IsDBNull(odt.Rows(0)("HospitalAddress1")) Then
                 _HosInfo = odt.Rows(0)("HospitalAddress1")
@@ -428,13 +414,11 @@ Partial Public Class PPortal_NewAppointment
 
                 Dim _UserBLL As PortalUserBLL
                 Dim _UserDTO As PortalUserDto
-                Dim ohoCode As String = Session("HoCode")
                 Session("HoCode") = cmbHospital.SelectedValue
                 _UserBLL = New PortalUserBLL
                 _UserDTO = _UserBLL.ValidateAndInsertUser(Session("Uname").ToString.Trim, Session("Pwd").ToString.Trim)
                 If Not IsNothing(_UserDTO) Then
                     If _UserDTO.UserCode <> "" Then
-                        Session.Add("PortalUserCode", _UserDTO.PunCode)
                         Session.Add("PortalUserCode", _UserDTO.PunCode)
                         Session.Add("PortalUserName", _UserDTO.UserName)
                         Session.Add("PortalPatient", _UserDTO.PatientNo)

@@ -137,8 +137,4 @@ Namespace Cylaza.Mediware.CAS.Core
         Public Property Add As Boolean
     End Class
 
-    Public Class OpConsultDto
-        Inherits DTO
-    End Class
-
 End Namespace

@@ -108,7 +108,4 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class UserProfileBLL
     End Class
 
-    Public Class OpConsultBLL
-    End Class
-
 End Namespace

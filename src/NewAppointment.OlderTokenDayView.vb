@@ -14,68 +14,19 @@ Partial Public Class PPortal_NewAppointment
         Dim sReturn As String
         Dim objGen As New GenFunction
         Dim objAppBLL As New AppointmentBLL
-        Dim objScheduleBLL As New ScheduleBLL
         Dim dtSlotSettings As New DataTable
         Dim dtDoctorApp As New DataTable
         Dim lstDoc As New List(Of DoctorDto)
         Dim dDate As Date
         Dim objDocBLL As New DoctorBLL
-        Dim objBlockBLL As New AppBlockBLL
-        Dim dtAppBlockDetails As New DataTable
         Dim sbAppToken As New System.Text.StringBuilder
-        Dim sSlotStatus As String
-        Dim sSlotDetails As String
-        Dim sSlotTime As String
-        Dim iToken As Integer
-        Dim iSlotStartTime As Integer
-        Dim sSlotHospital As String = ""
-        Dim sSlotDoctor As String = ""
-        Dim sSessionSlno As Integer
-        Dim sDesc As String = ""
-        Dim sNoDesc As String = ""
-        Dim iCnt As Integer = 0
-        Dim iAppToken As Integer = 1
         Dim iMinusToken As Integer = 0
-        Dim iSlotinterval As Integer
-        Dim NojSotsperRow As Integer
-        Dim iSlotEndTime As Integer
-        Dim bAppBlock As Boolean = False
-        Dim bDocOnLeave As Boolean = False
 
         Dim sADate As String
-        Dim sACmbDocCnt As String
-        Dim sImgDocCnt As String
-        Dim sAphlDocCnt As String
-        Dim sAppHospitalLimit As String = ""
-        Dim sAppDocLimit As String
-        Dim dApptime As String = ""
-        Dim nImgstartdate As String
-        Dim nImgenddate As String
-        Dim nImgenddate1 As String
-        Dim sSlotTime1 As String = ""
-        Dim sRes As String = ""
         Dim sImgRes As String = ""
-        Dim sHemsRes As String = ""
-        Dim sTab As String = ""
-        Dim sAllRes As String = ""
-        Dim sApptm As String = ""
-        Dim nImgendtime As Long = 0
-        Dim nImgstarttime As Long = 0
-        Dim nTime As String = ""
-        Dim nTimeinterval As Integer = 0
-        Dim nminstime As String = ""
-        Dim nmaxtime As String = ""
-        Dim nblocktime As String = ""
-        Dim nblocktime1 As String = ""
-        Dim bDocLeave As Boolean = False
-        Dim sBlockStatus As String
         Dim sDocImg As String
-        Dim sDocBlock As String
-        Dim sDocLeave As String
 
         Dim Docrights As New UserRightsDto
-        Dim objUserProfileBLL As New UserProfileBLL
-        Dim ObjRights As New UserRightsDto
         Dim objHosp As New HospitalDto
         Dim objHospBLL As New HospitalBLL
         Dim objCriteria As New Criteria
@@ -84,7 +35,6 @@ Partial Public Class PPortal_NewAppointment
         Dim bSlotLeave As Boolean = False
         Dim dtFill As New DataTable
 
-        Dim sCurrentSession As String
 
         Dim iSessionSlno As Integer = 0
 
@@ -100,7 +50,6 @@ Partial Public Class PPortal_NewAppointment
             dtDoctorApp = objAppBLL.GetAppointmentAsDt(Data("Doctor"), dDate, dDate, Data("Hospital"))
             lstDoc = objDocBLL.GetDoctorHaveAppCession(Data("Doctor"))
             dtFill = New AppointmentBLL().GetDoctorsLeaveFortheDay(Data("Doctor"), dDate, Data("Hospital"))
-            iCnt = lstDoc.Count
             sbAppToken.Append("<div style='width:100%; overflow:auto'>")
 
             iSessionSlno = 0
@@ -109,11 +58,8 @@ Partial Public Class PPortal_NewAppointment
                 For Each objDoc As DoctorDto In lstDoc
                     If (DoctorHaveConsultation(objDoc.DoCode, dDate, objHosp.HospitalCode) = True) Then
                         iSessionSlno = iSessionSlno + 1
-                        NojSotsperRow = CInt(IIf(iCnt < iSlotEndTime, iCnt, iSlotEndTime))
                         sbAppToken.AppendLine("<div title='Dr. " & StrConv(objDoc.DocName.Trim & " (" & objDoc.Speciality.Trim, VbStrConv.ProperCase) & ")' class='ScheduleTitle'>Dr. " & StrConv(objDoc.DocName.Trim & " (" & objDoc.Speciality.Trim, VbStrConv.ProperCase) & ") on " & objGen.GetDateString(dDate, "dd MMMM yyyy, dddd") & "</div>")
 
-                        bDocOnLeave = False
-                        iSlotStartTime = 0
                         Dim TokenRow As DataRow
                         For Each TokenRow In dtSlotSettings.Select("[DO_CODE]='" & objDoc.DoCode & "'", " CSN_STIME ASC")
 
@@ -126,8 +72,6 @@ Partial Public Class PPortal_NewAppointment
 
                             End If
 
-                            bDocOnLeave = True
-                            iSlotStartTime = iSlotStartTime + 1
                             iMinusToken = 0
                             sbAppToken.AppendLine("<div class='WCPer green' style='float:left;'>" & TokenRow("CSC_DESC") & "</div>")
                             If bSlotLeave = True Then

@@ -21,64 +21,40 @@ Partial Public Class PPortal_NewAppointment
         Dim Appointment As AppointmentBLL
         Dim AppBlockBLL As AppBlockBLL
         Dim criteria As Criteria
-        Dim docdto As DoctorDto
-        Dim listdoctor As List(Of DoctorDto)
         Dim doctorBll As DoctorBLL
         Dim dtblockingData As DataTable
         Dim apptData As DataTable
         Dim GenFunc As New GenFunction
-        Dim strSQL As String
         Dim dtDoctorLeaveDetail As DataTable
         Dim strDocLeaveComments As String = ""
         Dim dtHolidays As DataTable
         Dim hospitaldto As HospitalDto
         Dim hospitalbll As HospitalBLL
-        Dim Scheduletbl As ScheduleBLL
         Dim strHTML As StringBuilder
-        Scheduletbl = New ScheduleBLL
         Appointment = New AppointmentBLL
         apptData = New DataTable
         dtDoctorLeaveDetail = New DataTable
-        listdoctor = New List(Of DoctorDto)
         doctorBll = New DoctorBLL
         AppBlockBLL = New AppBlockBLL
         dtblockingData = New DataTable
         strHTML = New StringBuilder
-        Dim PerTokenTime As Double = 0
-        Dim Count As Double = 1
-        Dim Adva As Double = 0
-        Dim NonConsultCodes As String = ""
-        Dim restrict As Boolean = True
+        Dim tokenNo As Double = 1
         Dim doctorLeave As Boolean = False
-        Dim dtSessions As DataTable
-        Dim dv As DataView
         Dim slot_date As String
-        Dim slot_doc_Session As String
         Dim slot_slot As String
-        Dim slot_Session_Name As String = ""
-        Dim App_deatils_class As String
+        Dim bookedStyle As String
         Dim DocSpeciality As String = ""
-        Dim doctorleaveComments As String = ""
         Dim doc_name As String = ""
-        Dim NonConsultcheck As String = ""
-        Dim ListWalkinSessions As String = ""
-        Dim Leaveremarks As String = ""
         Dim NonCons As String = ""
         Dim StartTime As Date
-        Dim appTime As String = ""
-        Dim studycount As Integer = 0
-        Dim head As String = ""
         Dim IS_Holiday As Boolean = False
         Dim Holiday_Description As String = ""
         criteria = New Criteria
         Dim hospital As New HospitalBLL
         Dim hospitaldetail As New HospitalDto
-        Dim PaymentDoubleChecklist As New UserRightsDto
-        Dim PaymentDoubleCheckBall As New UserProfileBLL
-        Dim PaymentDoubleChecklisrt As New UserRightsDto
 
 
-        Dim j, k As Integer
+        Dim j As Integer
 
         Try
             hospitaldetail = hospital.Retrieve(criteria)(0)
@@ -129,8 +105,8 @@ Partial Public Class PPortal_NewAppointment
                 Dim ConType As String = "N"
                 ' Without a consultation on this day, only the "Doctor doesn't have Consultation"
                 ' message is produced.
-                Dim buffer As Boolean = DoctorHaveConsultation(Data("Doctor"), curdatedt, Data("Hospital"))
-                If buffer = True Then
+                Dim hasConsultation As Boolean = DoctorHaveConsultation(Data("Doctor"), curdatedt, Data("Hospital"))
+                If hasConsultation = True Then
                     Dim drDoctor() As DataRow
                     Dim objdoctorbll As DoctorBLL = New DoctorBLL
                     Dim dtDoctor As DataTable = objdoctorbll.GetDatatable()
@@ -177,7 +153,7 @@ Partial Public Class PPortal_NewAppointment
                                     doctorLeave = False
                                     Continue For
                                 End If
-                                Dim Token As Integer = New PortalUserBLL().GetAppointmentCountForToken(CStr(lobj("CS_CODE")), curdatedt, Data("Doctor"))
+                                Dim bookedTokens As Integer = New PortalUserBLL().GetAppointmentCountForToken(CStr(lobj("CS_CODE")), curdatedt, Data("Doctor"))
                                 Dim dvBlocks As DataRow()
                                 Dim strFilter = ""
                                 strFilter = "[AB_DoctorCode]='" & FilterLiteral(Data("Doctor")) & "' "
@@ -196,42 +172,42 @@ Partial Public Class PPortal_NewAppointment
                                 ' Capacity is the session total minus blocked tokens. A null total
                                 ' counts as 0.
                                 TotalTokens = TotalTokens - blockCount
-                                Dim PerTokenTime1 = If(IsDBNull(lobj("SSN_INETTOKEN")) = True, 0, lobj("SSN_INETTOKEN"))
-                                Dim Adva1 = If(IsDBNull(lobj("SSN_ADVSTEP")) = True, 0, lobj("SSN_ADVSTEP"))
-                                Dim starttime1 = If(IsDBNull(lobj("SSN_INETSTART")) = True, 0, lobj("SSN_INETSTART"))
+                                Dim webTokens = If(IsDBNull(lobj("SSN_INETTOKEN")) = True, 0, lobj("SSN_INETTOKEN"))
+                                Dim tokenStep = If(IsDBNull(lobj("SSN_ADVSTEP")) = True, 0, lobj("SSN_ADVSTEP"))
+                                Dim firstToken = If(IsDBNull(lobj("SSN_INETSTART")) = True, 0, lobj("SSN_INETSTART"))
                                 Dim UserinToken As Integer = New PortalUserBLL().GetAppointmentCountForUserInToken(CStr(HttpContext.Current.Session("Portaluser")), curdatedt, CStr(lobj("CS_CODE")), Data("Doctor"))
                                 ' The invariant culture gives a fixed three-letter day such as
                                 ' "MON" in any server culture. This is needed because it is
                                 ' matched against the DOC_NONCON text.
-                                Dim ConFirstDay = curdatedt.ToString("ddd", System.Globalization.CultureInfo.InvariantCulture).ToUpper()
+                                Dim dayName = curdatedt.ToString("ddd", System.Globalization.CultureInfo.InvariantCulture).ToUpper()
 
                                 ' A session whose bookings have reached the unblocked capacity
                                 ' adds no row at all, not even a "No Slots" message.
-                                If Token < TotalTokens Then
+                                If bookedTokens < TotalTokens Then
                                     NonCons = If(IsDBNull(lobj("DOC_NONCON")) = True, "", lobj("DOC_NONCON"))
                                     NonCons = StrConv(NonCons, VbStrConv.Uppercase)
                                     ' This is a substring match against the upper-cased
                                     ' non-consulting list, so any day code listed there shuts the
                                     ' session on that weekday.
-                                    If NonCons.IndexOf(ConFirstDay) >= 0 Then
+                                    If NonCons.IndexOf(dayName) >= 0 Then
                                         strHTML.AppendLine("<tr>")
                                         strHTML.AppendLine("<td colspan='3' class='NoSlots'> Non Consulting Session </td></tr>")
                                         Continue For
                                     End If
-                                    Dim col1 As Integer
+                                    Dim tokensLeft As Integer
 
                                     ' Once this user holds as many tokens in the session as
                                     ' SSN_INETTOKEN allows, the session shows "No Slots Available"
-                                    ' in place of a token list. Otherwise col1 free tokens at most
+                                    ' in place of a token list. Otherwise tokensLeft free tokens at most
                                     ' are listed: what the user may still take, and no more than
                                     ' the session has left.
-                                    If PerTokenTime1 > UserinToken Then
-                                        Dim max1 = TotalTokens - Token
-                                        Dim max2 = PerTokenTime1 - UserinToken
+                                    If webTokens > UserinToken Then
+                                        Dim max1 = TotalTokens - bookedTokens
+                                        Dim max2 = webTokens - UserinToken
                                         If max1 < max2 Then
                                             max2 = max1
                                         End If
-                                        col1 = max2
+                                        tokensLeft = max2
                                     Else
                                         strHTML.AppendLine("<tr>")
                                         strHTML.AppendLine("<td colspan='3' class='NoSlots'> No Slots Available </td></tr>")
@@ -242,19 +218,18 @@ Partial Public Class PPortal_NewAppointment
                                     ' the step before its first use. With start 10 and step 2,
                                     ' tokens 10, 12, 14 and so on are offered, at most SSN_INETTOKEN of
                                     ' them in all.
-                                    Count = starttime1 - Adva1
+                                    tokenNo = firstToken - tokenStep
                                     ' SSN_INETTOKEN token numbers are visited, the step setting
-                                    ' which ones, until col1 free tokens are listed.
-                                    Do While j < PerTokenTime1 AndAlso col1 > 0
-                                        Count = Count + Adva1
+                                    ' which ones, until tokensLeft free tokens are listed.
+                                    Do While j < webTokens AndAlso tokensLeft > 0
+                                        tokenNo = tokenNo + tokenStep
                                         j = j + 1
                                         Dim strtappfilter = ""
                                         strtappfilter = "[apbk_doctorcode]='" & FilterLiteral(Data("Doctor")) & "' and  [apbk_appcancel]='N' and "
-                                        strtappfilter = strtappfilter & " [APBK_SESSIONCODE]='" & lobj("cs_code") & "' and [APBK_APPTOKEN]=" & Count
+                                        strtappfilter = strtappfilter & " [APBK_SESSIONCODE]='" & lobj("cs_code") & "' and [APBK_APPTOKEN]=" & tokenNo
                                         Dim drdocapp As DataRow()
                                         drdocapp = apptData.Select(strtappfilter)
                                         Dim appTime1 As String = ""
-                                        appTime = ""
                                         ' A token with a live booking is never offered. It shows
                                         ' only as "You Have Booked" when the booking is this
                                         ' patient's own. Otherwise, and also when the patient
@@ -263,12 +238,12 @@ Partial Public Class PPortal_NewAppointment
                                             If Not IsDBNull(drdocapp(0)("ApBk_PtNo")) Then
                                                 If drdocapp(0)("ApBk_PtNo") = Data("Patient") Then
 
-                                                    App_deatils_class = " style='padding:0em;'"
+                                                    bookedStyle = " style='padding:0em;'"
                                                     slot_slot = "slot_box_text_2"
                                                     strHTML.AppendLine("<tr>")
-                                                    strHTML.AppendLine("<td class='SchBalance' style='width:30%;'> <div style='width:40%;padding:0px;text-align:center;' class='css_slot'>Token " & Count & "</div></td>")
+                                                    strHTML.AppendLine("<td class='SchBalance' style='width:30%;'> <div style='width:40%;padding:0px;text-align:center;' class='css_slot'>Token " & tokenNo & "</div></td>")
                                                     strHTML.AppendLine("<td class='SchBalance' style='width:40%;'> ")
-                                                    strHTML.AppendLine("<div class='" & slot_slot & "'  " & App_deatils_class & ">")
+                                                    strHTML.AppendLine("<div class='" & slot_slot & "'  " & bookedStyle & ">")
                                                     strHTML.AppendLine("<div class='SelfApp css_slot' style='text-align:center;'>You Have Booked</div>")
                                                     strHTML.AppendLine("</td>")
                                                     strHTML.AppendLine("<td class='SchBalance' style='width:30%;'></td> ")
@@ -297,12 +272,11 @@ Partial Public Class PPortal_NewAppointment
                                             ' The offset follows the token number, not the loop
                                             ' index. With a 09:00 start and 10 minutes per token,
                                             ' token 4 is shown at 09:30.
-                                            Dim total_minuits1 = PerTokenTime2 * (Count - 1)
-                                            Dim StartTime2 = StartTime.AddMinutes(total_minuits1)
+                                            Dim minutes = PerTokenTime2 * (tokenNo - 1)
+                                            Dim StartTime2 = StartTime.AddMinutes(minutes)
                                             StartTime = StartTime2
                                         End If
                                         slot_date = ""
-                                        slot_Session_Name = ""
                                         slot_slot = "slot_box_text_2"
                                         strHTML.AppendLine("<tr>")
                                         slot_date = "data-date='" & curdatedt.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "'"
@@ -310,14 +284,13 @@ Partial Public Class PPortal_NewAppointment
                                         Dim PortalAdvType As String = "F"
                                         ' data-mode is "S" when the session advances by a step and
                                         ' "F" otherwise.
-                                        If Adva1 > 0 Then
+                                        If tokenStep > 0 Then
                                             PortalAdvType = "S"
                                         End If
                                         slot_date = slot_date & " data-mode='" + PortalAdvType + "'"
                                         slot_date = slot_date + " data-session='" & lobj("CS_CODE") & "'"
-                                        slot_date = slot_date + " data-token='" & Count & "'"
-                                        slot_doc_Session = ""
-                                        slot_date = slot_date + " id='divSlot" & curdatedt.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & lobj("cs_code") & Count & "'"
+                                        slot_date = slot_date + " data-token='" & tokenNo & "'"
+                                        slot_date = slot_date + " id='divSlot" & curdatedt.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & lobj("cs_code") & tokenNo & "'"
                                         ' Only the exact value "24" selects 24-hour times.
                                         ' Anything else gives 12-hour times with AM/PM. The
                                         ' invariant culture keeps the AM/PM text fixed.
@@ -327,7 +300,7 @@ Partial Public Class PPortal_NewAppointment
                                             slot_date = slot_date & " data-slot='" & StartTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) + "'"
 
                                         End If
-                                        strHTML.AppendLine("<td class='SchBalance' style='width:30%;'> <div style='width:40%;padding:0px;text-align:center;' class='css_slot'>Token " & Count & "</div></td>")
+                                        strHTML.AppendLine("<td class='SchBalance' style='width:30%;'> <div style='width:40%;padding:0px;text-align:center;' class='css_slot'>Token " & tokenNo & "</div></td>")
 
                                         If TimeFormatCAS.Equals("24") Then
 
@@ -344,7 +317,7 @@ Partial Public Class PPortal_NewAppointment
 
                                         strHTML.AppendLine("<div id='ios-arrow-left' ><a href='#' class='BookNow' data-teleconsult='" + ConType + "' >Book Now</a></div></td>")
                                         strHTML.AppendLine("</tr>")
-                                        col1 = col1 - 1
+                                        tokensLeft = tokensLeft - 1
                                     Loop
                                 End If
                             Next

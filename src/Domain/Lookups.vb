@@ -105,7 +105,4 @@ Namespace Cylaza.Mediware.CAS.Domain
         End Function
     End Class
 
-    Public Class UserProfileBLL
-    End Class
-
 End Namespace

@@ -22,15 +22,13 @@ Partial Class PPortal_NewAppointment
 
         Dim _responseMessage As String
 
-        Dim post As HospitalDto = New HospitalDto
-        Dim PostBll As New HospitalBLL
-        Dim Post_C As New Criteria
-        Dim PostArray As Array
+        Dim hospital As HospitalDto
+        Dim hospitalBll As New HospitalBLL
+        Dim hospitalCriteria As New Criteria
         Dim genFun As New GenFunction
 
         Dim schedule As ScheduleBLL = New ScheduleBLL
         Dim appCls As AppointmentBLL = New AppointmentBLL
-        Dim docCls As DoctorBLL = New DoctorBLL
         Dim blockingCls As New AppBlockBLL
 
         Dim dtSch As New DataTable
@@ -42,20 +40,19 @@ Partial Class PPortal_NewAppointment
         Dim TokenNo As Integer = 1
         Dim SlotTime As DateTime
         Dim RowSpan As Integer
-        Dim lvExit As Integer = 27
         Dim SlotFound As Boolean = False
         Dim SlotFound_ForAnyDoc As Boolean = False
         Dim NoSchApp As Boolean = False
-        Dim TheadSchAval As Boolean = True
+        Dim withinLimit As Boolean = True
         Dim Sch_OnHoliday As Boolean = False
-        Dim HoDiscription As String = ""
+        Dim holidayText As String = ""
         Dim slots As Integer = 6
         Dim start As Integer = 0
-        Dim SchSl_Days As Integer = 0
+        Dim maxBookingDays As Integer = 0
         Dim DocOnLeave As Boolean = False
         Dim LeaveReason As String = ""
         Dim DateDif As Integer
-        Dim Posclear As New Criteria
+        Dim curHospitalCriteria As New Criteria
         Dim SchDate As Date
         Try
 
@@ -70,23 +67,23 @@ Partial Class PPortal_NewAppointment
 
             '' Getsd the future getting max,min days
             Dim objBll As New Cylaza.Mediware.CAS.Domain.PortalUserBLL()
-            Dim profile As DataTable = objBll.GetAdvanceBookingParameter(HttpContext.Current.Session("HoCode"))
-            If Not IsNothing(profile) AndAlso profile.Rows.Count > 0 Then
-                If Not (IsDBNull(profile.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS"))) Then
-                    SchSl_Days = profile.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS")
+            Dim advanceBookingDt As DataTable = objBll.GetAdvanceBookingParameter(HttpContext.Current.Session("HoCode"))
+            If Not IsNothing(advanceBookingDt) AndAlso advanceBookingDt.Rows.Count > 0 Then
+                If Not (IsDBNull(advanceBookingDt.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS"))) Then
+                    maxBookingDays = advanceBookingDt.Rows(0)("MHN_MAXFUTUREAPPOINTDAYS")
                 End If
             End If
-            ' With no parameter row or a null value, SchSl_Days stays 0, so the limit is today and
+            ' With no parameter row or a null value, maxBookingDays stays 0, so the limit is today and
             ' any week starting today or later shows no day columns.
-            Dim tFromDay As DateTime = DateTime.Now.Date
-            tFromDay = tFromDay.AddDays(SchSl_Days)
+            Dim bookingLimit As DateTime = DateTime.Now.Date
+            bookingLimit = bookingLimit.AddDays(maxBookingDays)
 
-            post = PostBll.Retrieve(Post_C)(0)
+            hospital = hospitalBll.Retrieve(hospitalCriteria)(0)
             dtSch = schedule.GetScheduleForDoctor(Data("Doctor"), SchDate, SchDate.AddDays(slots), Data("Hospital").Trim())
             dtApp = appCls.GetAppointmentAsDt(Data("Doctor"), SchDate, SchDate.AddDays(slots), (Data("Hospital").Trim()))
             dtBlock = blockingCls.GetAppSlotBlockingForDoctor(Data("Hospital").Trim(), Data("Doctor"), SchDate, SchDate.AddDays(slots))
 
-            Dim dHoli As DataTable = New AppointmentBLL().GetHospitalHolidays(Data("Hospital").Trim())
+            Dim holidayDt As DataTable = New AppointmentBLL().GetHospitalHolidays(Data("Hospital").Trim())
 
             vSB.Append("<div style='width:100%; overflow:visible'>")
             ' j runs 0 to slots, 7 days, matching the SchDate to SchDate.AddDays(slots) range the
@@ -94,9 +91,9 @@ Partial Class PPortal_NewAppointment
             For j = 0 To slots
                 ' Each day is checked against the limit; the first day past it ends the week, and
                 ' "No Schedule Found" follows the days already drawn.
-                If (SchDate.AddDays(j) >= tFromDay) Then
+                If (SchDate.AddDays(j) >= bookingLimit) Then
 
-                    TheadSchAval = False
+                    withinLimit = False
                     Exit For
                 End If
 
@@ -110,11 +107,11 @@ Partial Class PPortal_NewAppointment
                 ' CStr formats the date in the current culture, unlike the invariant dd/MM/yyyy
                 ' used for datestring above, so this match depends on how that string compares
                 ' with HOD_DATE.
-                Dim hodSt_LsD() As DataRow = dHoli.Select("[HOD_DATE]='" + CStr(SchDate.AddDays(j)) + "'")
+                Dim holidayRows() As DataRow = holidayDt.Select("[HOD_DATE]='" + CStr(SchDate.AddDays(j)) + "'")
 
-                If hodSt_LsD.Count > 0 Then
+                If holidayRows.Count > 0 Then
                     Sch_OnHoliday = True
-                    HoDiscription = If(Not IsDBNull(hodSt_LsD(0)("HOC_DESC")), hodSt_LsD(0)("HOC_DESC"), "")
+                    holidayText = If(Not IsDBNull(holidayRows(0)("HOC_DESC")), holidayRows(0)("HOC_DESC"), "")
                 Else
                     Sch_OnHoliday = False
                 End If
@@ -122,17 +119,17 @@ Partial Class PPortal_NewAppointment
                 If Sch_OnHoliday Then
                     vSB.AppendLine("<table style='width:100%' border='0' cellpadding='0' cellspacing='0' class='tablestyle'>")
 
-                    vSB.AppendLine("<tr><td colspan='3' class='NoSlots'>Hospital Holiday - " & HoDiscription & " </td></tr>")
+                    vSB.AppendLine("<tr><td colspan='3' class='NoSlots'>Hospital Holiday - " & holidayText & " </td></tr>")
                     vSB.AppendLine("</table>")
 
                     Sch_OnHoliday = True
                 Else
-                    Posclear.Clear()
+                    curHospitalCriteria.Clear()
                     ' The first hospital record decides whether the count lookup is made as a
                     ' central hospital ("Y") or not ("N").
-                    Dim curPost As HospitalDto = New HospitalBLL().Retrieve(Posclear)(0)
+                    Dim curHospital As HospitalDto = New HospitalBLL().Retrieve(curHospitalCriteria)(0)
                     Dim CenHosp As String = "N"
-                    If curPost.CentralHospital Then
+                    If curHospital.CentralHospital Then
                         CenHosp = "Y"
                     End If
                     If dr.Count > 0 Then
@@ -153,7 +150,7 @@ Partial Class PPortal_NewAppointment
                                 SlotFound_ForAnyDoc = False
                                 Exit For
                             End If
-                            Dim cswDocOnLeave As DataTable = New Cylaza.Mediware.CAS.Domain.AppointmentBLL().GetDoctorsLeaveFortheDay(Data("Doctor"), SchDate.AddDays(j), Data("Hospital"))
+                            Dim leaveDt As DataTable = New Cylaza.Mediware.CAS.Domain.AppointmentBLL().GetDoctorsLeaveFortheDay(Data("Doctor"), SchDate.AddDays(j), Data("Hospital"))
 
                             Do While SlotTime <= sdr("ToTime")
                                 ' Times are compared as HHmm numbers, e.g. 09:30 becomes 930, so
@@ -165,8 +162,8 @@ Partial Class PPortal_NewAppointment
                                 ' the DataTable.Select filter.
                                 strQuery = "[DO_CODE]='" & FilterLiteral(Data("Doctor")) & "' AND " & tSlotTime & " >= [ST_TIME] AND " & tSlotTime & "<=[EN_TIME] "
 
-                                If cswDocOnLeave.Rows.Count > 0 Then
-                                    Dim drDocLeaveTime As DataRow() = cswDocOnLeave.Select(strQuery)
+                                If leaveDt.Rows.Count > 0 Then
+                                    Dim drDocLeaveTime As DataRow() = leaveDt.Select(strQuery)
                                     If (drDocLeaveTime.Count > 0) Then
                                         DocOnLeave = True
                                         LeaveReason = drDocLeaveTime(0)("DOC_REMARKS").ToString
@@ -343,7 +340,7 @@ Partial Class PPortal_NewAppointment
                 vSB.AppendLine("<div class='WCPer' style='height:50px;float:left;'>&nbsp;</div>")
                 vSB.AppendLine("</div>")
             Next
-            If TheadSchAval = False Then
+            If withinLimit = False Then
                 vSB.AppendLine("<div class='NoSlots'> No Schedule Found </div>")
 
             End If

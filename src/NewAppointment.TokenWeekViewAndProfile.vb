@@ -15,13 +15,13 @@ Partial Public Class PPortal_NewAppointment
     <WebMethod()>
     Private Shared Function AppWeek_Token_View(ByVal Data As Dictionary(Of String, String), ByVal TimeFormatCAS As String) As String
 
-        Dim genFun As New GenFunction, renderString As String, curDate As DateTime, selDateAbsolute As DateTime
+        Dim genFun As New GenFunction, renderString As String, curDate As DateTime, bookingLimit As DateTime
         Try
             If Not genFun.ConvertToDate(Data("Date"), curDate, "dd/MM/yyyy") Then
                 curDate = Date.Today
             End If
-            If Not genFun.ConvertToDate(Data("Date"), selDateAbsolute, "dd/MM/yyyy") Then
-                selDateAbsolute = Date.Today
+            If Not genFun.ConvertToDate(Data("Date"), bookingLimit, "dd/MM/yyyy") Then
+                bookingLimit = Date.Today
             End If
             Dim curPage As Integer = Val(Data("CurPage").Trim())
             Dim NoOfUnits As Integer = 6
@@ -43,46 +43,46 @@ Partial Public Class PPortal_NewAppointment
             ' limit of 10 days, page 0 shows all seven days. Page 1 starts at day +7 and shows
             ' days +7, +8 and +9, then stops at +10. A missing or null limit leaves 0, so the
             ' first day already meets the cut-off and only "No Schedule Found" is rendered.
-            selDateAbsolute = selDateAbsolute.AddDays(maxbookingdays)
+            bookingLimit = bookingLimit.AddDays(maxbookingdays)
 
             Dim appCnt As Integer = 0
 
             Dim i, tokenNum As Integer, tbl As DataTable
             Dim tblApp As DataTable
             Dim tblBlock As DataTable
-            Dim hosplidt As DataTable
-            Dim hospcancelday = ""
+            Dim holidayDt As DataTable
+            Dim holidayText = ""
             Dim objDoctorSchedule As New ScheduleBLL()
             Dim objHospital As New HospitalBLL(), objHospCriteria As New Criteria, objHospitalDto As New HospitalDto
             objHospitalDto = objHospital.Retrieve(objHospCriteria)(0)
             tbl = New DataTable
             Dim objDoctorAppointment As New AppointmentBLL()
-            Dim objDoctorBLL As New DoctorBLL, sb As New System.Text.StringBuilder
+            Dim sb As New System.Text.StringBuilder
             Dim objAppBlock As New AppBlockBLL()
             tblBlock = New DataTable
             tblApp = New DataTable
             ' This stays True only when all seven days render without reaching the booking
             ' cut-off.
-            Dim docbreak As Boolean = True
+            Dim withinLimit As Boolean = True
             Dim isdoctorleave As Boolean = False
             Dim DOC_REMARKS = ""
             Dim DOC_SPECIALITY As String = ""
             Dim DOC_NAME As String = ""
-            Dim Noncondated = ""
-            Dim Hospitalcancel As Boolean = False
+            Dim nonConsultDays = ""
+            Dim isHoliday As Boolean = False
 
             tbl = objDoctorSchedule.GetScheduleForDoctor(Data("Doctor"), curDate, curDate.AddDays(NoOfUnits), Data("Hospital").Trim())
             tblApp = objDoctorAppointment.GetAppointmentAsDt(Data("Doctor"), curDate, curDate.AddDays(NoOfUnits), Data("Hospital").Trim())
             tblBlock = objAppBlock.GetAppSlotBlockingForDoctor(Data("Hospital").Trim(), Data("Doctor"), curDate, curDate.AddDays(NoOfUnits))
 
-            hosplidt = New AppointmentBLL().GetHospitalHolidays(Data("Hospital").Trim())
+            holidayDt = New AppointmentBLL().GetHospitalHolidays(Data("Hospital").Trim())
             sb.Append("<div style='width:100%; overflow:visible'>")
 
             For i = 0 To NoOfUnits
-                ' Hitting the cut-off ends the whole week, not just this day. Clearing docbreak
+                ' Hitting the cut-off ends the whole week, not just this day. Clearing withinLimit
                 ' makes "No Schedule Found" follow the days already rendered.
-                If curDate.AddDays(i) >= selDateAbsolute Then
-                    docbreak = False
+                If curDate.AddDays(i) >= bookingLimit Then
+                    withinLimit = False
                     Exit For
                 End If
                 ' Each day column takes Int(100 / 7) - 0.5 = 13.5% of the width, which leaves room
@@ -93,22 +93,22 @@ Partial Public Class PPortal_NewAppointment
                 Dim leaveDt As DataTable
                 leaveDt = New AppointmentBLL().GetDoctorsLeaveFortheDay(Data("Doctor"), curDate.AddDays(i), Data("Hospital").Trim())
                 Dim hosholiday() As DataRow
-                hosholiday = hosplidt.Select("[HOD_DATE]='" & curDate.AddDays(i) & "'")
+                hosholiday = holidayDt.Select("[HOD_DATE]='" & curDate.AddDays(i) & "'")
                 If (hosholiday.Count > 0) Then
-                    Hospitalcancel = True
-                    hospcancelday = If(Not IsDBNull((hosholiday(0)("HOC_DESC"))), hosholiday(0)("HOC_DESC"), "")
+                    isHoliday = True
+                    holidayText = If(Not IsDBNull((hosholiday(0)("HOC_DESC"))), hosholiday(0)("HOC_DESC"), "")
                 Else
-                    Hospitalcancel = False
+                    isHoliday = False
                 End If
                 ' Tele is reset each day to "N". It becomes the doctor's DOC_TELECONSULT value
                 ' only when the doctor row is found.
                 Dim Tele As String = "N"
-                If Hospitalcancel = True Then
+                If isHoliday = True Then
                     sb.AppendLine("<table style='width:100%' border='0' cellpadding='0' cellspacing='0' class='tablestyle'>")
-                    sb.AppendLine("<tr><td colspan='3' class='NoSlots'>Hospital Holiday - " & hospcancelday & " </td></tr>")
+                    sb.AppendLine("<tr><td colspan='3' class='NoSlots'>Hospital Holiday - " & holidayText & " </td></tr>")
                     sb.AppendLine("</table>")
 
-                    Hospitalcancel = True
+                    isHoliday = True
                 Else
                     If DoctorHaveConsultation(Data("Doctor"), curDate.AddDays(i), Data("Hospital")) Then
                         Dim doctorDt As DataTable
@@ -152,20 +152,20 @@ Partial Public Class PPortal_NewAppointment
                                         Continue For
                                     End If
                                     Dim tokencount As Integer = New PortalUserBLL().GetAppointmentCountForToken(row.Item("CS_CODE"), curDate.AddDays(i), Data("Doctor"))
-                                    Dim tokenrun = IIf(IsDBNull(row.Item("Total")), 0, row.Item("Total"))
-                                    Dim TokenAdvTimer = IIf(IsDBNull(row.Item("SSN_INETTOKEN")), 0, row.Item("SSN_INETTOKEN"))
+                                    Dim totalTokens = IIf(IsDBNull(row.Item("Total")), 0, row.Item("Total"))
+                                    Dim webTokens = IIf(IsDBNull(row.Item("SSN_INETTOKEN")), 0, row.Item("SSN_INETTOKEN"))
                                     Dim TokenAdvStep = IIf(IsDBNull(row.Item("SSN_ADVSTEP")), 0, row.Item("SSN_ADVSTEP"))
                                     Dim SSN_INETSTART = IIf(IsDBNull(row.Item("SSN_INETSTART")), 0, row.Item("SSN_INETSTART"))
-                                    Dim userleaved As Integer = New PortalUserBLL().GetAppointmentCountForUserInToken(HttpContext.Current.Session("Portaluser"), curDate.AddDays(i), row.Item("CS_CODE"), Data("Doctor"))
+                                    Dim userTokens As Integer = New PortalUserBLL().GetAppointmentCountForUserInToken(HttpContext.Current.Session("Portaluser"), curDate.AddDays(i), row.Item("CS_CODE"), Data("Doctor"))
 
                                     ' This gives the upper-case invariant short day name, such as
                                     ' "MON". DOC_NONCON is searched as a substring, so any list
                                     ' that contains that text marks the session as non-consulting.
                                     Dim strWeekName = curDate.AddDays(i).ToString("ddd", Globalization.CultureInfo.InvariantCulture).ToUpper()
-                                    Noncondated = If(IsDBNull(row.Item("DOC_NONCON")), "", row.Item("DOC_NONCON"))
-                                    Noncondated = StrConv(Noncondated, VbStrConv.Uppercase)
+                                    nonConsultDays = If(IsDBNull(row.Item("DOC_NONCON")), "", row.Item("DOC_NONCON"))
+                                    nonConsultDays = StrConv(nonConsultDays, VbStrConv.Uppercase)
 
-                                    If Noncondated.IndexOf(strWeekName) >= 0 Then
+                                    If nonConsultDays.IndexOf(strWeekName) >= 0 Then
                                         sb.AppendLine(" <div class='NoSlots' style=''>")
                                         sb.AppendLine(" Non Consulting Session ")
                                         sb.AppendLine("</div>")
@@ -175,22 +175,22 @@ Partial Public Class PPortal_NewAppointment
 
                                     ' A session whose booked count has reached its Total is
                                     ' skipped with no message at all.
-                                    If tokencount >= tokenrun Then
+                                    If tokencount >= totalTokens Then
                                         Continue For
                                     End If
 
-                                    Noncondated = If(IsDBNull(row.Item("DOC_NONCON")), "", row.Item("DOC_NONCON"))
-                                    Noncondated = StrConv(Noncondated, VbStrConv.Uppercase)
-                                    If Noncondated.IndexOf(strWeekName) >= 0 Then
+                                    nonConsultDays = If(IsDBNull(row.Item("DOC_NONCON")), "", row.Item("DOC_NONCON"))
+                                    nonConsultDays = StrConv(nonConsultDays, VbStrConv.Uppercase)
+                                    If nonConsultDays.IndexOf(strWeekName) >= 0 Then
                                         sb.AppendLine("<tr>")
                                         sb.AppendLine("<td colspan='3' class='NoSlots'> Non Consulting Session </td></tr>")
                                     Else
 
 
-                                        If TokenAdvTimer > userleaved Then
-                                            appCnt = TokenAdvTimer - userleaved
-                                            If (tokenrun - tokencount) < appCnt Then
-                                                appCnt = (tokenrun - tokencount)
+                                        If webTokens > userTokens Then
+                                            appCnt = webTokens - userTokens
+                                            If (totalTokens - tokencount) < appCnt Then
+                                                appCnt = (totalTokens - tokencount)
                                             End If
                                         Else
 
@@ -205,7 +205,7 @@ Partial Public Class PPortal_NewAppointment
                                         ' step of 0 repeats the start token every time. No more than
                                         ' appCnt free tokens are listed.
                                         tokenNum = SSN_INETSTART - TokenAdvStep
-                                        While (tokenC < TokenAdvTimer) AndAlso appCnt > 0
+                                        While (tokenC < webTokens) AndAlso appCnt > 0
                                             tokenNum += TokenAdvStep
                                             tokenC = tokenC + 1
 
@@ -308,7 +308,7 @@ Partial Public Class PPortal_NewAppointment
                 sb.AppendLine("</div>")
             Next
 
-            If Not docbreak Then
+            If Not withinLimit Then
                 sb.AppendLine("<div class='NoSlots' style='width:90%'> No Schedule Found </div>")
             End If
             sb.AppendLine("</div>")

@@ -22,7 +22,7 @@ Partial Public Class PPortal_NewAppointment
         Dim Ptfee As Double = 0
         Dim Consultfee As Decimal = 0
         Dim ProFee As Double = 0
-        Dim ROFee As String = 0
+        Dim registrationFee As String = 0
         Dim objPatientBll As PatientBLL = New PatientBLL
         Dim objCriteria As Criteria = New Criteria
         Dim objAppFeeCalcDTO As AppFeeCalcDTO = New AppFeeCalcDTO
@@ -44,7 +44,7 @@ Partial Public Class PPortal_NewAppointment
             objAppFeeCalcDTO.Doctor = Docode
             Dim TbPatientType As DataTable = New AppointmentBLL().GetFeesForPatient(objPatient, objAppFeeCalcDTO, "PATIENTPORTAL", ConsultType)
             Dim feesarray As String()
-            Dim teleconsultFee As String = 0
+            Dim grossConsultFee As String = 0
             If Not IsNothing(TbPatientType) Then
                 If TbPatientType.Rows.Count > 0 Then
                     ' If several rows share a TYP, the last one overwrites the earlier ones.
@@ -83,14 +83,14 @@ Partial Public Class PPortal_NewAppointment
                                         ' it.
                                         If Not IsNothing(dtConsultFee) AndAlso dtConsultFee.Rows.Count > 0 AndAlso Val(dtConsultFee.Rows(0)("ConsultFee").ToString()) > 0 Then
                                             Consultfee = Val(dtConsultFee.Rows(0)("ConsultFee").ToString())
-                                            teleconsultFee = Val(dtConsultFee.Rows(0)("ConsultFee").ToString())
+                                            grossConsultFee = Val(dtConsultFee.Rows(0)("ConsultFee").ToString())
                                         Else
                                             ' The percentage discount is field 0 times field 1
                                             ' over 100. With 200 and 10 it is 20.
                                             Consultfee = Val(TbPatientType.Rows(p).Item("FEE")) - (Convert.ToDecimal(feesarray(0)) * Convert.ToDecimal(feesarray(1)) / 100)
                                             Ptfee = FormatNumber(feesarray(1), 2)
                                             ProFee = FormatNumber((Convert.ToDecimal(feesarray(0)) * Convert.ToDecimal(feesarray(1)) / 100), 2)
-                                            teleconsultFee = Val(TbPatientType.Rows(p).Item("FEE"))
+                                            grossConsultFee = Val(TbPatientType.Rows(p).Item("FEE"))
                                         End If
                                     Else
                                         ' A non-zero fixed amount in field 7 takes precedence over
@@ -103,7 +103,7 @@ Partial Public Class PPortal_NewAppointment
                                             Ptfee = FormatNumber(feesarray(1), 2)
                                             ProFee = FormatNumber((Convert.ToDecimal(feesarray(0)) * Convert.ToDecimal(feesarray(1)) / 100), 2)
                                         End If
-                                        teleconsultFee = Val(TbPatientType.Rows(p).Item("FEE"))
+                                        grossConsultFee = Val(TbPatientType.Rows(p).Item("FEE"))
                                     End If
 
                                 Else
@@ -112,12 +112,12 @@ Partial Public Class PPortal_NewAppointment
                                     Ptfee = FormatNumber(feesarray(1), 2)
 
                                     ProFee = FormatNumber((Convert.ToDecimal(feesarray(0)) * Convert.ToDecimal(feesarray(1)) / 100), 2)
-                                    teleconsultFee = Val(TbPatientType.Rows(p).Item("FEE"))
+                                    grossConsultFee = Val(TbPatientType.Rows(p).Item("FEE"))
                                 End If
                             Else
                                 ' An empty string gives Val = 0, so a missing consultation code
                                 ' adds nothing.
-                                teleconsultFee = ""
+                                grossConsultFee = ""
                             End If
 
 
@@ -125,18 +125,18 @@ Partial Public Class PPortal_NewAppointment
 
                         If (TbPatientType.Rows(p).Item("TYP") = "RN") Then
                             If IsDBNull(TbPatientType.Rows(p).Item("PD_CODE")) = False Then
-                                ROFee = Val(TbPatientType.Rows(p).Item("FEE"))
+                                registrationFee = Val(TbPatientType.Rows(p).Item("FEE"))
                             Else
-                                ROFee = ""
+                                registrationFee = ""
                             End If
                         End If
                     Next
                 End If
             End If
 
-            ' teleconsultFee holds the gross consultation fee and ProFee the discount. Admin 50,
+            ' ProFee is the discount on the gross consultation fee. Admin 50,
             ' fee 200, registration 30 and discount 20 give 260.
-            calcFee = Val(adminFee + Val(teleconsultFee) + Val(ROFee)) - ProFee
+            calcFee = Val(adminFee + Val(grossConsultFee) + Val(registrationFee)) - ProFee
 
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message &

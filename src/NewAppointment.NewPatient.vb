@@ -31,8 +31,7 @@ Partial Class PPortal_NewAppointment
                 Bal = -1 * chargeable
                 .NetBalance = Bal
             End With
-            Dim ret As New Object
-            ret = New PortalUserBLL().UpdatePortalFund(ObjPortalFund)
+            Dim ret As Object = New PortalUserBLL().UpdatePortalFund(ObjPortalFund)
             ' The session is updated only when the BLL returns a Boolean True. Any other result
             ' leaves Session("Balance") as it was.
             If TypeOf ret Is Boolean Then
@@ -51,7 +50,7 @@ Partial Class PPortal_NewAppointment
     Private Sub FillSalutation()
         Dim objCrt As New Cylaza.Mediware.CAS.Core.Criteria
         Dim objSal As New Cylaza.Mediware.CAS.Domain.SalutationBLL
-        Dim dt As DataTable = New DataTable
+        Dim dt As DataTable
 
         objCrt.Clear()
         ' Only active salutations are listed.
@@ -141,9 +140,8 @@ Partial Class PPortal_NewAppointment
         Dim dtAppDate As DateTime
         Dim objfunc As New GenFunction
         Try
-            Dim ObjHosDto As New HospitalSettingsDto
             Dim SettingsBll As New SettingsBLL
-            ObjHosDto = SettingsBll.GetHospitalSettings()
+            Dim ObjHosDto As HospitalSettingsDto = SettingsBll.GetHospitalSettings()
             With ObjNewPatfromPortal
                 .PtName = Data("PtName").ToString.Trim
                 .Salutation = Data("SaCode").ToString.Trim
@@ -220,8 +218,7 @@ Partial Class PPortal_NewAppointment
                 .ApBk_AppStandBy = "N"
 
             End With
-            Dim PNODto As New PortalNewPatientDTO
-            PNODto = New PortalUserBLL().Create(ObjNewPatfromPortal, False, False, Nothing, "")
+            Dim PNODto As PortalNewPatientDTO = New PortalUserBLL().Create(ObjNewPatfromPortal, False, False, Nothing, "")
             ' ApBk_SLNO is 0 when the booking was not created.
             If PNODto.ApBk_SLNO <> 0 Then
                 If System.Web.HttpContext.Current.Session("Payment") = "Y" Then

@@ -124,27 +124,27 @@ Partial Public Class PPortal_NewAppointment
                         End If
                     End If
 
-                    Dim _mailtat As String = ""
+                    Dim _mailStat As String = ""
 
                     If SendApntSlipAsMail(oAppointment.ApBk_SLNO, oAppointment.ApBk_AppHospitalCode) = True Then
-                        _mailtat = "Success"
+                        _mailStat = "Success"
                     Else
-                        _mailtat = "Failure"
+                        _mailStat = "Failure"
                     End If
-                    Dim Speacility As String = "", DrName As String = ""
+                    Dim Speciality As String = "", DrName As String = ""
 
                     Dim Subwhere As String = " A.Do_Code = '" & Replace(oAppointment.ApBk_DoctorCode, "'", "''") & "' "
                     Dim _Table1 As DataTable = New DoctorBLL().GetDatatable(Subwhere, oAppointment.ApBk_AppHospitalCode)
                     If Not IsNothing(_Table1) Then
                         If _Table1.Rows.Count > 0 Then
-                            Speacility = _Table1.Rows(0)("DocSpeciality").ToString()
+                            Speciality = _Table1.Rows(0)("DocSpeciality").ToString()
                             DrName = _Table1.Rows(0)("DocName").ToString()
                         End If
                     End If
 
                     Dim _pDetail As New Dictionary(Of String, String)
 
-                    _pDetail.Add("Speciality", Speacility)
+                    _pDetail.Add("Speciality", Speciality)
                     _pDetail.Add("PatientName", oAppointment.ApBk_PtName)
                     _pDetail.Add("DoctorName", "Dr." & DrName)
                     _pDetail.Add("appdate", oGenFunction.GetDateString(oAppointment.ApBk_AppDate, "dd/MM/yyyy"))
@@ -169,7 +169,7 @@ Partial Public Class PPortal_NewAppointment
                     _pDetail.Add("BkSlno", oAppointment.ApBk_SLNO)
                     _pDetail.Add("Balance", System.Web.HttpContext.Current.Session("Balance").ToString())
 
-                    _pDetail.Add("MailStat", _mailtat)
+                    _pDetail.Add("MailStat", _mailStat)
                     _pDetail.Add("Status", "Success")
 
                     Return _pDetail
@@ -203,7 +203,7 @@ Partial Public Class PPortal_NewAppointment
                     oAppointment = oPBLL.GenerateCancelledAppointment(oAppointmentDTO)
 
                     If oAppointment.ApBk_SLNO <> 0 Then
-                        Dim Speacility As String = "", DrName As String = "", _mailtat As String = "Success"
+                        Dim Speciality As String = "", DrName As String = "", _mailStat As String = "Success"
                         Dim Subwhere As String = " A.Do_Code = '" & Replace(oAppointment.ApBk_DoctorCode, "'", "''") & "' "
 
 
@@ -212,7 +212,7 @@ Partial Public Class PPortal_NewAppointment
                         If Not IsNothing(_Table1) Then
 
                             If _Table1.Rows.Count > 0 Then
-                                Speacility = _Table1.Rows(0)("DocSpeciality").ToString()
+                                Speciality = _Table1.Rows(0)("DocSpeciality").ToString()
                                 DrName = _Table1.Rows(0)("DocName").ToString()
 
 
@@ -222,7 +222,7 @@ Partial Public Class PPortal_NewAppointment
 
                         Dim _pDetail As New Dictionary(Of String, String)
 
-                        _pDetail.Add("Speciality", Speacility)
+                        _pDetail.Add("Speciality", Speciality)
                         _pDetail.Add("PatientName", oAppointment.ApBk_PtName)
                         _pDetail.Add("DoctorName", "Dr." & DrName)
                         _pDetail.Add("appdate", oGenFunction.GetDateString(oAppointment.ApBk_AppDate, "dd/MMM/yyyy") & "," & oAppointment.ApBk_AppDate.ToString("dddd"))
@@ -236,7 +236,7 @@ Partial Public Class PPortal_NewAppointment
 
                         _pDetail.Add("BkSlno", oAppointment.ApBk_SLNO)
                         _pDetail.Add("Balance", "0")
-                        _pDetail.Add("MailStat", _mailtat)
+                        _pDetail.Add("MailStat", _mailStat)
 
                         _pDetail.Add("PtNo", oAppointment.ApBk_PtNo)
                         _pDetail.Add("hospitalCode", oAppointment.ApBk_LocalHospitalCode)

@@ -40,7 +40,7 @@ Partial Public Class PPortal_NewAppointment
         strHTML = New StringBuilder
         Dim tokenNo As Double = 1
         Dim doctorLeave As Boolean = False
-        Dim slot_date As String
+        Dim slotAttributes As String
         Dim slot_slot As String
         Dim bookedStyle As String
         Dim DocSpeciality As String = ""
@@ -276,28 +276,28 @@ Partial Public Class PPortal_NewAppointment
                                             Dim StartTime2 = StartTime.AddMinutes(minutes)
                                             StartTime = StartTime2
                                         End If
-                                        slot_date = ""
+                                        slotAttributes = ""
                                         slot_slot = "slot_box_text_2"
                                         strHTML.AppendLine("<tr>")
-                                        slot_date = "data-date='" & curdatedt.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "'"
-                                        slot_date = slot_date + " data-doc='" & HttpUtility.HtmlEncode(Data("Doctor")) & "'"
+                                        slotAttributes = "data-date='" & curdatedt.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "'"
+                                        slotAttributes = slotAttributes + " data-doc='" & HttpUtility.HtmlEncode(Data("Doctor")) & "'"
                                         Dim PortalAdvType As String = "F"
                                         ' data-mode is "S" when the session advances by a step and
                                         ' "F" otherwise.
                                         If tokenStep > 0 Then
                                             PortalAdvType = "S"
                                         End If
-                                        slot_date = slot_date & " data-mode='" + PortalAdvType + "'"
-                                        slot_date = slot_date + " data-session='" & lobj("CS_CODE") & "'"
-                                        slot_date = slot_date + " data-token='" & tokenNo & "'"
-                                        slot_date = slot_date + " id='divSlot" & curdatedt.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & lobj("cs_code") & tokenNo & "'"
+                                        slotAttributes = slotAttributes & " data-mode='" + PortalAdvType + "'"
+                                        slotAttributes = slotAttributes + " data-session='" & lobj("CS_CODE") & "'"
+                                        slotAttributes = slotAttributes + " data-token='" & tokenNo & "'"
+                                        slotAttributes = slotAttributes + " id='divSlot" & curdatedt.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & lobj("cs_code") & tokenNo & "'"
                                         ' Only the exact value "24" selects 24-hour times.
                                         ' Anything else gives 12-hour times with AM/PM. The
                                         ' invariant culture keeps the AM/PM text fixed.
                                         If TimeFormatCAS.Equals("24") Then
-                                            slot_date = slot_date & " data-slot='" & StartTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) + "'"
+                                            slotAttributes = slotAttributes & " data-slot='" & StartTime.ToString("HH:mm", System.Globalization.CultureInfo.InvariantCulture) + "'"
                                         Else
-                                            slot_date = slot_date & " data-slot='" & StartTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) + "'"
+                                            slotAttributes = slotAttributes & " data-slot='" & StartTime.ToString("hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) + "'"
 
                                         End If
                                         strHTML.AppendLine("<td class='SchBalance' style='width:30%;'> <div style='width:40%;padding:0px;text-align:center;' class='css_slot'>Token " & tokenNo & "</div></td>")
@@ -313,7 +313,7 @@ Partial Public Class PPortal_NewAppointment
                                         ' The hidden div carries the slot details (date, doctor,
                                         ' mode, session, token, time) in data attributes for the
                                         ' Book Now link beside it.
-                                        strHTML.AppendLine("<div class='" & slot_slot & "'  " & slot_date & " style='display:none;'></div>")
+                                        strHTML.AppendLine("<div class='" & slot_slot & "'  " & slotAttributes & " style='display:none;'></div>")
 
                                         strHTML.AppendLine("<div id='ios-arrow-left' ><a href='#' class='BookNow' data-teleconsult='" + ConType + "' >Book Now</a></div></td>")
                                         strHTML.AppendLine("</tr>")

@@ -23,10 +23,9 @@ Partial Public Class PPortal_NewAppointment
         Dim oAppointment As New AppointmentDto
         Dim oGenFunction As New GenFunction
         Try
-            Dim oHosDTO As New HospitalSettingsDto
             Dim oHSB As New SettingsBLL
 
-            oHosDTO = oHSB.GetHospitalSettings()
+            Dim oHosDTO As HospitalSettingsDto = oHSB.GetHospitalSettings()
             Dim oDt As DataTable
             Dim bkDate, frmTm, toTm As New DateTime
 
@@ -272,8 +271,7 @@ Partial Public Class PPortal_NewAppointment
 
 
             Dim oPBLL As PortalUserBLL = New PortalUserBLL
-            Dim oPUser As New DataTable
-            oPUser = oPBLL.UserDetails(HttpContext.Current.Session("PortalUserCode"))
+            Dim oPUser As DataTable = oPBLL.UserDetails(HttpContext.Current.Session("PortalUserCode"))
 
             oGenFunc.CheckPotalSession()
 
@@ -284,8 +282,7 @@ Partial Public Class PPortal_NewAppointment
 
             Dim ou = New PortalUserBLL()
             Dim user As Object = HttpContext.Current.Session("PortalUser")
-            Dim oPortaluser As New DataTable
-            oPortaluser = ou.GetUsers(user, "A"c)
+            Dim oPortaluser As DataTable = ou.GetUsers(user, "A"c)
             dt = oAppointmentBLL.GetAppointmentInfo(Bk_Slno, HoCode, "", "S")
             Dim _Path As String = Web.HttpContext.Current.Server.MapPath(".") & "\html\"
             Dim _file As FileInfo = New FileInfo(_Path & "AppointmentSlip.html")
@@ -340,7 +337,7 @@ Partial Public Class PPortal_NewAppointment
     End Function
 
     Private Shared Function HospitalInformationIncReport(ByRef _FileData As String) As Boolean
-        Dim odt As New DataTable
+        Dim odt As DataTable
         Dim oHospitalBLL As New HospitalBLL
         Try
             odt = oHospitalBLL.RetrieveAsDt()

@@ -169,7 +169,7 @@ Partial Public Class PPortal_NewAppointment
         Dim objAppBLL As New AppointmentBLL
         Dim objGen As New GenFunction
         Dim sNonCons As String = ""
-        Dim dtNonConDays As New DataTable
+        Dim dtNonConDays As DataTable
         Dim sDate As String = ""
         Try
             dtNonConDays = objAppBLL.GetNonConsultingDays(sDoCode, sHospital)
